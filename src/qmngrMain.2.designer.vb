@@ -1,0 +1,59 @@
+Partial Class QmngrMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents SerialPortBase As System.IO.Ports.SerialPort
+    Friend WithEvents lblBaseVer As System.Windows.Forms.Label
+    Friend WithEvents lblPrinterStatus As System.Windows.Forms.Label
+    Friend WithEvents lblTotalShirts As System.Windows.Forms.Label
+    Friend WithEvents cboAHDmode As System.Windows.Forms.ComboBox
+    Friend WithEvents lblAHDmode As System.Windows.Forms.Label
+    Friend WithEvents lblAHDgap As System.Windows.Forms.Label
+    Friend WithEvents numAHDgap As System.Windows.Forms.NumericUpDown
+    Friend WithEvents cmdAutoLevel As System.Windows.Forms.Button
+    Friend WithEvents lblPass As System.Windows.Forms.Label
+    Friend WithEvents cboPass As System.Windows.Forms.ComboBox
+    Friend WithEvents lblAutoClean As System.Windows.Forms.Label
+    Friend WithEvents cboAutoClean As System.Windows.Forms.ComboBox
+    Friend WithEvents cmdMaintainGo As System.Windows.Forms.Button
+    Friend WithEvents cmdConfig As System.Windows.Forms.Button
+    Friend WithEvents cmdStart As System.Windows.Forms.Button
+    Friend WithEvents tmrComm As System.Windows.Forms.Timer
+    Friend WithEvents grpBase As System.Windows.Forms.GroupBox
+    Friend WithEvents grpPrinter As System.Windows.Forms.GroupBox
+    Friend WithEvents lblJob As System.Windows.Forms.Label
+    Friend WithEvents lblQueue As System.Windows.Forms.Label
+    Friend WithEvents panColor As System.Windows.Forms.Panel
+    Friend WithEvents lblJobStatus2 As System.Windows.Forms.Label
+    Friend WithEvents cboJobInQ2 As System.Windows.Forms.ComboBox
+    Friend WithEvents cboQueue2 As System.Windows.Forms.ComboBox
+    Friend WithEvents panWhite As System.Windows.Forms.Panel
+    Friend WithEvents lblJobStatus1 As System.Windows.Forms.Label
+    Friend WithEvents cboJobInQ1 As System.Windows.Forms.ComboBox
+    Friend WithEvents cboQueue1 As System.Windows.Forms.ComboBox
+    Friend WithEvents lblNumJobs As System.Windows.Forms.Label
+    Friend WithEvents lblNumJobsQ2 As System.Windows.Forms.Label
+    Friend WithEvents lblNumJobsQ1 As System.Windows.Forms.Label
+    Friend WithEvents tmrAHDgap As System.Windows.Forms.Timer
+    Friend WithEvents numCopies As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lstJobs As System.Windows.Forms.ListBox
+    Friend WithEvents numColorCnt As System.Windows.Forms.NumericUpDown
+    Friend WithEvents cmdRemoveWht As System.Windows.Forms.Button
+    Friend WithEvents cmdNextWht As System.Windows.Forms.Button
+    Friend WithEvents cmdStopWht As System.Windows.Forms.Button
+    Friend WithEvents numWhiteCnt As System.Windows.Forms.NumericUpDown
+    Friend WithEvents tipHelp As System.Windows.Forms.ToolTip
+    Friend WithEvents lblCount As System.Windows.Forms.Label
+    Friend WithEvents cmdYmove As System.Windows.Forms.Button
+    Friend WithEvents numYposition As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblCopies As System.Windows.Forms.Label
+    Friend WithEvents cmdNextClr As System.Windows.Forms.Button
+    Friend WithEvents cmdRemoveClr As System.Windows.Forms.Button
+    Friend WithEvents cmdStopClr As System.Windows.Forms.Button
+    Friend WithEvents tmrQueue As System.Windows.Forms.Timer
+    Friend WithEvents cmdCancelAll As System.Windows.Forms.Button
+    Friend WithEvents prgPassTime As System.Windows.Forms.ProgressBar
+    Friend WithEvents numPassTime As System.Windows.Forms.NumericUpDown
+    Friend WithEvents lblPassTime As System.Windows.Forms.Label
+    Friend WithEvents tmrPass As System.Windows.Forms.Timer
+
+End Class
