@@ -272,4 +272,19 @@ Partial Public Class QmngrMain
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Lets commands go to the base or holds them back (while the platen moves or prints): sets
+    ''' bTXavailable and enables the base controls that send a command and have no enable rule of
+    ''' their own. GO also needs a maintenance function chosen.
+    ''' </summary>
+    Private Sub CommunicationControlEnable(ByVal bEnable As Boolean)
+        bTXavailable = bEnable
+        cboAHDmode.Enabled = bEnable
+        cboAutoClean.Enabled = bEnable
+        cboMaintenence.Enabled = bEnable
+        cmdMaintainGo.Enabled = bEnable And cboMaintenence.SelectedIndex > 0
+        cmdNozzleCheck.Enabled = bEnable
+        cmdYmove.Enabled = bEnable
+    End Sub
+
 End Class

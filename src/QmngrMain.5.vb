@@ -9,26 +9,6 @@ Imports System.Threading
 Partial Public Class QmngrMain
     Inherits System.Windows.Forms.Form
 
-    Private Const CMD_PASS_MODE_DUAL_TIMED As Integer = 88
-    Private Const CMD_PASS_MODE_DUAL_MANUAL As Integer = 86
-
-    Private Const CMD_AHD_MODE_NORMAL As Integer = 54
-    Private Const CMD_AHD_MODE_MANUAL As Integer = 55
-    Private Const CMD_AHD_MODE_SEMIAUTO As Integer = 56
-    Private Const CMD_AHD_AUTOLEVEL As Integer = 60
-    Private Const CMD_MEASURE_BEAM_SPACE As Integer = 63
-    Private Const CMD_SHIRT_DONE As Integer = 66
-    Private Const CMD_SHIRT_DONE_W_NAME As Integer = 70
-    Private Const CMD_SET_AUTO_CLEAN_TIME As Integer = 116
-    Private Const CMD_FORCE_SLEEP_MODE As Integer = 129
-    Private Const CMD_AUTO_CLEAN_TIME_NEVER As Integer = 130
-
-
-
-    Private Const STATUS_AHD_FAULT = 20
-
-    Private Const SHIRT_STATUS_WHITE_ABORTING = 14  'no way to do this but use a true status to Q2 tell it to abort current job
-
     Private Sub AdvanceToNextJob()
         Dim bSearching As Boolean = True
         Dim nLen, n As Integer

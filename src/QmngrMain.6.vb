@@ -9,8 +9,6 @@ Partial Public Class QmngrMain
     Inherits System.Windows.Forms.Form
 
 #Region "Const"
-    Const CMD_NEXT_LAYER As Integer = 65
-    Const SHIRT_STATUS_WHITE_PRINTING As Integer = 11
 #End Region
 
 #Region "Form references"

@@ -7,15 +7,6 @@ Imports System.Drawing
 Partial Public Class QmngrMain
     Inherits System.Windows.Forms.Form
 
-    Const CMD_AUTO_CLEAN_TIME_16_HRS As Int32 = 128
-    ''' <summary>
-    ''' White-pass stage codes stored in Title.ShirtStatus. WHITE_DONE makes a printed white job
-    ''' show in gold.
-    ''' </summary>
-    Const SHIRT_STATUS_WHITE_PRINTING As Int32 = 11
-    Const SHIRT_STATUS_WHITE_FINISHING As Int32 = 12
-    Const SHIRT_STATUS_WHITE_DONE As Int32 = 13
-
     ''' <summary>
     ''' Polls both queues on each tick. It updates the online indicator, rebuilds the job list when
     ''' the job count changes, maps each current job's status flags to its label, and advances the
