@@ -353,11 +353,11 @@ Partial Public Class QmngrMain
                         'getting respone for request to find out autolean time
                         If VerifyChkSum(4) = True Then
                             bBlockCombo = True
-                            ' Reply 0 selects index 7 (NEVER). Any other reply r selects index r -
+                            ' Reply 0 selects index 14 (NEVER). Any other reply r selects index r -
                             ' 3, so reply 3 is index 0 and reply 5 is index 2. The item order in
                             ' cboAutoClean has to match this.
                             If RXbuffer(2) = 0 Then
-                                cboAutoClean.SelectedIndex = 7
+                                cboAutoClean.SelectedIndex = 14
                                 My.Computer.FileSystem.WriteAllText(LogFileName, "Clean time : NEVER" & vbCrLf, True)
                             Else
                                 cboAutoClean.SelectedIndex = RXbuffer(2) - 3

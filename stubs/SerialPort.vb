@@ -87,6 +87,11 @@ Namespace Global.System.IO.Ports
             End If
         End Sub
 
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            Close()
+            MyBase.Dispose(disposing)
+        End Sub
+
         Public Sub Write(ByVal buffer() As Byte, ByVal offset As Integer, ByVal count As Integer)
             If Not IsOpen Then Throw New InvalidOperationException("The port is closed.")
             output.Write(buffer, offset, count)

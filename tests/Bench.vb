@@ -125,6 +125,11 @@ Public Class Bench
         Return ReadShared(Path.Combine(Work, "base.log"))
     End Function
 
+    ''' <summary>How often a text stands in a log.</summary>
+    Public Shared Function Count(ByVal log As String, ByVal what As String) As Integer
+        Return (log.Length - log.Replace(what, "").Length) \ what.Length
+    End Function
+
     Private Shared Function ReadShared(ByVal fileName As String) As String
         If Not File.Exists(fileName) Then Return ""
         Using reader As New StreamReader(New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
@@ -137,11 +142,15 @@ Public Class Bench
         base.StandardInput.WriteLine(status)
     End Sub
 
-    Public Sub StartBase()
-        socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM200 pty,raw,echo=0,link=base.pty") With {.UseShellExecute = False, .WorkingDirectory = Work})
-        WaitFor("socat's pty pair", Function() File.Exists(Path.Combine(Work, "COM200")) And File.Exists(Path.Combine(Work, "base.pty")), 10)
+    ''' <summary>Links the port to a base stand-in over socat.</summary>
+    Public Sub StartBase(Optional ByVal port As String = "COM200")
+        File.Delete(Path.Combine(Work, "base.pty"))
+        File.Delete(Path.Combine(Work, port))
+        socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & port & " pty,raw,echo=0,link=base.pty") With {.UseShellExecute = False, .WorkingDirectory = Work})
+        WaitFor("socat's pty pair", Function() File.Exists(Path.Combine(Work, port)) And File.Exists(Path.Combine(Work, "base.pty")), 10)
+        Dim readyBefore As Integer = Count(BaseLog(), "ready")
         base = Process.Start(New ProcessStartInfo("mono", """" & BaseExe & """ base.pty base.log") With {.UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Work})
-        WaitFor("the base stand-in", Function() BaseLog().Contains("ready"), 10)
+        WaitFor("the base stand-in", Function() Count(BaseLog(), "ready") > readyBefore, 10)
     End Sub
 
     ''' <summary>Stops (True) or continues (False) the base stand-in's process.</summary>
@@ -151,10 +160,11 @@ Public Class Bench
 
     ''' <summary>Takes the serial link away, as a pulled cable does.</summary>
     Public Sub StopLink()
-        socat.Kill()
+        Process.Start("kill", CStr(socat.Id)).WaitForExit()
         socat.WaitForExit()
         base.Kill()
-        WaitFor("COM200 gone", Function() Not File.Exists(Path.Combine(Work, "COM200")), 10)
+        base.WaitForExit()
+        WaitFor("the link gone", Function() Not File.Exists(Path.Combine(Work, "base.pty")), 10)
     End Sub
 
     ' A test starts with the settings the program ships with.
@@ -167,6 +177,8 @@ Public Class Bench
     End Sub
 
     Private Sub DialogTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles DialogTimer.Tick
+        ' A dialog that the program shows again is a new box to answer.
+        answered.RemoveAll(Function(box) Not box.Visible)
         For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
             If box.Modal AndAlso Not answered.Contains(box) Then
                 answered.Add(box)
