@@ -319,6 +319,37 @@ Partial Public Class QmngrMain
         My.Computer.FileSystem.WriteAllText(LogFileName, "User ran Test AHD." & vbCrLf, True)
     End Sub
 
+    Private Sub cmdNozzleCheck_Click(sender As Object, e As EventArgs) Handles cmdNozzleCheck.Click
+        ' The base's print ready then sends the check pattern to the nozzle-check queue (Case 101).
+        bNozzleCheckInProgress = True
+        SerialPortBase.ReceivedBytesThreshold = 1
+        SendByte(CMD_DO_NOZZLE_CHECK, False)
+        My.Computer.FileSystem.WriteAllText(LogFileName, "User ran Nozzle Check." & vbCrLf, True)
+    End Sub
+
+    Private Sub cboMaintenence_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cboMaintenence.SelectedIndexChanged
+        ' Index 0 is the heading "Maintenance", not a function.
+        cmdMaintainGo.Enabled = cboMaintenence.SelectedIndex > 0
+    End Sub
+
+    Private Sub cmdMaintainGo_Click(sender As Object, e As EventArgs) Handles cmdMaintainGo.Click
+        If bTXavailable Then
+            Select Case cboMaintenence.Text
+                Case "Cleaning Cycle"
+                    SerialPortBase.ReceivedBytesThreshold = 1
+                    SendByte(CMD_START_CLEANING_CYCLE, False)
+                    My.Computer.FileSystem.WriteAllText(LogFileName, "User started a Cleaning Cycle." & vbCrLf, True)
+                Case "Wiper Clean"
+                    SerialPortBase.ReceivedBytesThreshold = 1
+                    SendByte(CMD_WIPER_CLEAN_FUNCTION, False)
+                    My.Computer.FileSystem.WriteAllText(LogFileName, "User ran Wiper Clean." & vbCrLf, True)
+                Case Else
+                    ' The base has no command for the other functions.
+                    lblPrinterStatus.Text = "Printer Status : " & cboMaintenence.Text & " is not available"
+            End Select
+        End If
+    End Sub
+
     Private Sub tmrPass_Tick(sender As Object, e As EventArgs) Handles tmrPass.Tick
         If 0 < nSecondPassTimer Then
             nSecondPassTimer -= 1

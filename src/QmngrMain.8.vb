@@ -284,6 +284,47 @@ Partial Public Class QmngrMain
         End If
     End Sub
 
+    Private Sub cmdReprinter_Click(sender As System.Object, e As System.EventArgs) Handles cmdReprinter.Click
+        ' Aborts the job at the printer so that it is ready to print again (tmrScript_Tick).
+        If CurrentJobInQ1 IsNot Nothing AndAlso (CurrentJobInQ1.JobStatus And PrintJobStatus.Printing) Then
+            JobPrinting = CurrentJobInQ1
+        Else
+            JobPrinting = CurrentJobInQ2
+        End If
+        If JobPrinting Is Nothing Then
+            MsgBox("Nothing to Remove.", vbOKOnly, "Print Queue Empty")
+        Else
+            ScriptCommand = COMMAND_PAUSE
+            ScriptTimeout = SHIRT_STATUS_WHITE_START
+            tmrScript.Enabled = True
+        End If
+    End Sub
+
+    Private Sub chk2pass_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles chk2pass.CheckedChanged
+        ' Selecting a title shows its setting here; only a change of it is a change of the counts.
+        If nTitleSelected >= 0 And nTitleSelected < nNumberOfTitles Then
+            If JobTitles(nTitleSelected).rapid2ndColor <> chk2pass.Checked Then
+                JobTitles(nTitleSelected).rapid2ndColor = chk2pass.Checked
+                bCountsExist = True
+            End If
+        End If
+    End Sub
+
+    Private Sub cmdTest_Click(sender As System.Object, e As System.EventArgs) Handles cmdTest.Click
+        ' Debugging: releases the next layer as a print ready does.
+        Select Case NextRelease
+            Case 1
+                TryReleaseQ1()
+            Case 2
+                TryReleaseQ2()
+        End Select
+    End Sub
+
+    Private Sub cmdRead_Click(sender As System.Object, e As System.EventArgs) Handles cmdRead.Click
+        ' Debugging: the status of the selected white and color jobs.
+        lblData.Text = "W: " & If(CurrentJobInQ1 Is Nothing, "-", CurrentJobInQ1.JobStatus.ToString()) & "  C: " & If(CurrentJobInQ2 Is Nothing, "-", CurrentJobInQ2.JobStatus.ToString())
+    End Sub
+
     Private Sub cmdDeleteTitle_Click(sender As System.Object, e As System.EventArgs) Handles cmdDeleteTitle.Click
         Dim pt As Integer
 

@@ -22,6 +22,8 @@ Public Class Bench
     Public ReadOnly Answers As New Queue(Of Action(Of Form))
     Public ReadOnly Seen As New List(Of String)
     Private ReadOnly answered As New List(Of Form)
+    ' Every text the status line has shown.
+    Public ReadOnly StatusShown As New List(Of String)
     Private WithEvents DialogTimer As New Windows.Forms.Timer With {.Interval = 50}
     Private socat, base As Process
 
@@ -40,6 +42,8 @@ Public Class Bench
     ''' <summary>Creates and shows the window, as the program does at its start.</summary>
     Public Sub Open()
         Form = New QmngrMain()
+        Dim status As Control = Form.Controls.Find("lblPrinterStatus", True)(0)
+        AddHandler status.TextChanged, Sub() StatusShown.Add(status.Text)
         Form.Show()
         Application.DoEvents()
     End Sub
