@@ -27,11 +27,16 @@ Public Class Bench
     Private WithEvents DialogTimer As New Windows.Forms.Timer With {.Interval = 50}
     Private socat, base As Process
 
-    Public Sub New(Optional ByVal queues() As String = Nothing, Optional ByVal withBase As Boolean = True, Optional ByVal open As Boolean = True)
+    ''' <param name="jobs">Jobs put into the first queue before the window opens.</param>
+    Public Sub New(Optional ByVal queues() As String = Nothing, Optional ByVal withBase As Boolean = True, Optional ByVal open As Boolean = True, Optional ByVal jobs() As String = Nothing)
         Directory.CreateDirectory(Work)
         Environment.CurrentDirectory = Work
-        For Each queue As String In If(queues, {"PowerRIP", "R1800"})
+        queues = If(queues, {"PowerRIP", "R1800"})
+        For Each queue As String In queues
             Directory.CreateDirectory(Path.Combine("spool", queue))
+        Next
+        For Each job As String In If(jobs, {})
+            AddJob(queues(0), job)
         Next
         ResetSettings()
         If withBase Then StartBase()

@@ -45,10 +45,7 @@ Public Class HandlerTests
 
     <Fact>
     Public Sub TwoColorPassesPrintTheColorLayerTwiceAndAreSaved()
-        Using bench As New Bench(open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.Open()
+        Using bench As New Bench(jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)"})
             bench.WaitConnected()
             bench.Ctl(Of CheckBox)("chk2pass").Checked = True
             bench.Click("cmdStart")
@@ -68,10 +65,7 @@ Public Class HandlerTests
             bench.Click("cmdReprinter")
             Assert.Contains(bench.Seen, Function(box) box.StartsWith("Print Queue Empty: ") And box.Contains("Nothing to Remove."))
         End Using
-        Using bench As New Bench(open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.Open()
+        Using bench As New Bench(jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)"})
             bench.WaitConnected()
             ' Nothing is printing: the script gives up and sends the head home.
             bench.Click("cmdReprinter")
@@ -88,10 +82,7 @@ Public Class HandlerTests
 
     <Fact>
     Public Sub DebugButtonsReleaseTheNextLayerAndReadTheJobs()
-        Using bench As New Bench(withBase:=False, open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.Open()
+        Using bench As New Bench(withBase:=False, jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)"})
             bench.WaitFor("the title", Function() bench.Ctl(Of ListBox)("lstJobs").Items.Count = 1)
             bench.Ctl(Of Button)("cmdTest").Visible = True
             bench.Ctl(Of Button)("cmdRead").Visible = True

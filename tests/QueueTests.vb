@@ -53,11 +53,7 @@ Public Class QueueTests
 
     <Fact>
     Public Sub CopiesSetTheCountsOfTheSelectedTitle()
-        Using bench As New Bench(withBase:=False, open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.AddJob("PowerRIP", "Logo  (1 - color)")
-            bench.Open()
+        Using bench As New Bench(withBase:=False, jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)", "Logo  (1 - color)"})
             bench.WaitFor("the titles", Function() Items(bench, "lstJobs").Length = 2)
             bench.Ctl(Of NumericUpDown)("numCopies").Value = 3
             Assert.Equal(3D, bench.Ctl(Of NumericUpDown)("numWhiteCnt").Value)
@@ -74,11 +70,7 @@ Public Class QueueTests
 
     <Fact>
     Public Sub RunsAProductionRun()
-        Using bench As New Bench(open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.AddJob("PowerRIP", "Logo  (1 - color)")
-            bench.Open()
+        Using bench As New Bench(jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)", "Logo  (1 - color)"})
             bench.WaitConnected()
             bench.Ctl(Of NumericUpDown)("numCopies").Value = 2
             ' First shirt of Shirt1: white, then color, then another shirt of the title.
@@ -110,10 +102,7 @@ Public Class QueueTests
 
     <Fact>
     Public Sub TimedPassModeCountsThePassTimeDown()
-        Using bench As New Bench(open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.Open()
+        Using bench As New Bench(jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)"})
             bench.WaitConnected()
             bench.Ctl(Of ComboBox)("cboPass").SelectedIndex = 2
             bench.Ctl(Of NumericUpDown)("numPassTime").Value = 3
@@ -131,10 +120,7 @@ Public Class QueueTests
 
     <Fact>
     Public Sub StopHoldsALayerAndPlayReleasesIt()
-        Using bench As New Bench(open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.Open()
+        Using bench As New Bench(jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)"})
             bench.WaitConnected()
             bench.Click("cmdStopWht")
             Assert.Equal("Stopped", bench.Text("lblJobStatus1"))
@@ -155,12 +141,7 @@ Public Class QueueTests
 
     <Fact>
     Public Sub DeletesRefreshesAndCancelsTitles()
-        Using bench As New Bench(withBase:=False, open:=False)
-            bench.AddJob("PowerRIP", "Shirt1  (1 - white)")
-            bench.AddJob("PowerRIP", "Shirt1  (2 - color)")
-            bench.AddJob("PowerRIP", "Logo  (1 - color)")
-            bench.AddJob("PowerRIP", "Cap  (1 - white)")
-            bench.Open()
+        Using bench As New Bench(withBase:=False, jobs:={"Shirt1  (1 - white)", "Shirt1  (2 - color)", "Logo  (1 - color)", "Cap  (1 - white)"})
             bench.WaitFor("the titles", Function() Items(bench, "lstJobs").Length = 3)
             bench.Click("cmdDeleteTitle")
             Assert.Equal({"1   of Logo", "1   of Cap"}, Items(bench, "lstJobs"))
