@@ -129,7 +129,6 @@ Namespace Global.System.Printing
         Public Function AddJob(ByVal jobName As String) As PrintSystemJobInfo
             Dim job As New PrintSystemJobInfo(Me, NextJobId())
             job.Store(jobName, PrintJobStatus.Printing, "")
-            job.Refresh()
             job.JobStream = New FileStream(job.FileName, FileMode.Append, FileAccess.Write)
             Return job
         End Function
