@@ -240,7 +240,12 @@ Module BaseUnit
     End Sub
 
     Private Function ReadByte() As Integer
-        Dim value As Integer = device.ReadByte()
+        Dim value As Integer = -1
+        Try
+            value = device.ReadByte()
+        Catch ex As IOException
+            ' The other end of the link has gone.
+        End Try
         If value < 0 Then
             Log("device closed")
             End
