@@ -103,15 +103,12 @@ Public Class BaseTests
             bench.WaitConnected()
             Dim pass As ComboBox = bench.Ctl(Of ComboBox)("cboPass")
             pass.SelectedIndex = 1
-            bench.WaitFor("rapid", Function() bench.BaseLog().Contains("got 33 pass mode"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 33 pass mode")
             pass.SelectedIndex = 2
-            bench.WaitFor("timed", Function() bench.BaseLog().Contains("got 88 pass mode"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 88 pass mode")
             Assert.True(bench.Ctl(Of NumericUpDown)("numPassTime").Visible)
             pass.SelectedIndex = 0
-            bench.WaitFor("manual", Function() bench.BaseLog().Contains("got 86 pass mode"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 86 pass mode")
             Assert.False(bench.Ctl(Of NumericUpDown)("numPassTime").Visible)
             bench.Click("lblPass")
             bench.WaitFor("the mode read back", Function() Bench.Count(bench.BaseLog(), "got 31") = 2)
@@ -124,11 +121,9 @@ Public Class BaseTests
             bench.WaitConnected()
             Dim clean As ComboBox = bench.Ctl(Of ComboBox)("cboAutoClean")
             clean.SelectedIndex = 3
-            bench.WaitFor("6 hours", Function() bench.BaseLog().Contains("got 116 6 250 clean time"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 116 6 250 clean time")
             clean.SelectedIndex = 14
-            bench.WaitFor("never", Function() bench.BaseLog().Contains("got 130 clean time never"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 130 clean time never")
             clean.SelectedIndex = 0
             bench.WaitFor("sleep", Function() bench.BaseLog().Contains("got 129 sleep"))
             ' The time is read back after a forced sleep; a clean time of 0 is NEVER.

@@ -70,6 +70,12 @@ Public Class Bench
         Loop
     End Sub
 
+    ''' <summary>Waits for the base to log what it got, then for the program to handle its reply.</summary>
+    Public Sub WaitBaseGot(ByVal logged As String)
+        WaitFor(logged, Function() BaseLog().Contains(logged))
+        Pump(1)
+    End Sub
+
     ''' <summary>Lets the window run for a while.</summary>
     Public Sub Pump(ByVal seconds As Double)
         Dim deadline As DateTime = DateTime.Now.AddSeconds(seconds)

@@ -106,8 +106,7 @@ Public Class QueueTests
             bench.WaitConnected()
             bench.Ctl(Of ComboBox)("cboPass").SelectedIndex = 2
             bench.Ctl(Of NumericUpDown)("numPassTime").Value = 3
-            bench.WaitFor("timed", Function() bench.BaseLog().Contains("got 88 pass mode"))
-            bench.Pump(1)
+            bench.WaitBaseGot("got 88 pass mode")
             bench.Click("cmdStart")
             bench.WaitFor("the pass time asked", Function() bench.BaseLog().Contains("push 114"))
             bench.WaitFor("the pass time sent", Function() bench.BaseLog().Contains("got 3 pass time"))
