@@ -571,7 +571,8 @@ Partial Public Class QmngrMain
     End Sub
 
     Private Sub lblAutoClean_Click(sender As System.Object, e As System.EventArgs) Handles lblAutoClean.Click
-
+        'Read the Auto Clean Time from the Base Board
+        bCmdGetAutoCleanTime = True
     End Sub
 
     Private Sub lblAHDmode_Click(sender As System.Object, e As System.EventArgs) Handles lblAHDmode.Click

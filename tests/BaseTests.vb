@@ -135,7 +135,7 @@ Public Class BaseTests
     End Sub
 
     <Fact>
-    Public Sub RereadsTotalsFromTheirLabels()
+    Public Sub RereadsTotalsAndCleanTimeFromTheirLabels()
         Using bench As New Bench()
             bench.WaitConnected()
             bench.Click("lblTotalShirts")
@@ -143,6 +143,10 @@ Public Class BaseTests
             bench.Pump(1)
             bench.Click("lblTotalLayers")
             bench.WaitFor("totals a third time", Function() Bench.Count(bench.BaseLog(), "got 140") = 3)
+            bench.Pump(1)
+            bench.Click("lblAutoClean")
+            bench.WaitFor("the clean time again", Function() Bench.Count(bench.BaseLog(), "got 117 clean time") = 2)
+            bench.WaitFor("the base's hours shown", Function() bench.Text("cboAutoClean") = "8 hours")
         End Using
     End Sub
 
