@@ -126,6 +126,9 @@ Public Class QueueTests
             bench.Click("cmdStart")
             bench.WaitFor("the ready held", Function() bench.Text("lblPrinterStatus") = "Printer Status : Queue is stopped")
             Assert.Equal("Paused", bench.Jobs("PowerRIP")(0)(1))
+            ' The base's print ready waits for the printer: no layer is released, so no done.
+            bench.Pump(4)
+            Assert.DoesNotContain("push 105", bench.BaseLog())
             bench.Click("cmdNextWht")
             Assert.Equal("Paused", bench.Text("lblJobStatus1"))
             bench.Answers.Enqueue(AddressOf Bench.Cancel)
@@ -135,6 +138,7 @@ Public Class QueueTests
             Assert.Contains(bench.Seen, Function(box) box.StartsWith("Print Confirmation: ") And box.Contains("Do you want to print anyway?"))
             Assert.Equal("Printing", bench.Jobs("PowerRIP")(0)(1))
             Assert.Contains("User forced white job release with 'play' button.", bench.LogText())
+            bench.WaitFor("the white layer done", Function() bench.StatusShown.Contains("Printer Status : White Layer Done"))
         End Using
     End Sub
 

@@ -4,9 +4,11 @@
 ' changed only by what it receives: requests get their replies, settings are kept, and a print
 ' cycle runs on from a start. While it moves or prints, the program holds back its requests and
 ' status polls (bTXavailable), so the base gives each status of a cycle as it comes to it; its
-' resting states (17 idle at home, 104 holding, 51 sleep) only answer polls. A number on a line
-' of standard input becomes the reply to the next status poll. Every request and reply is
-' logged, one line each.
+' resting states (17 idle at home, 104 holding, 51 sleep) only answer polls. Print ready waits
+' for the printer: it comes to done 3 s after a job of the spool folder ($QMAN_SPOOL, else
+' "spool" under the working folder) is written with a Printing status. The platen's travel
+' home takes 3 s. A number on a line of standard input becomes the reply to the next status
+' poll. Every request and reply is logged, one line each.
 '   mono BaseUnit.exe <device> <log>
 Imports System.IO
 Imports System.Threading
@@ -36,6 +38,8 @@ Module BaseUnit
     ' The status the cycle comes to next, and when.
     Private nNextStatus As Integer
     Private dNextAt As DateTime
+    ' When print ready was reached: a job printing since then is the released layer.
+    Private dReadyAt As DateTime
 
     Sub Main(ByVal args() As String)
         Dim devicePath As String = If(args.Length > 0, args(0), "base.pty")
@@ -171,9 +175,7 @@ Module BaseUnit
                 ShirtDone()
             Case 81
                 Log("got 81 head home")
-                Push(16)
-                nStatus = 17
-                nNextStatus = 0
+                ComeTo(16, 3)
             Case 60
                 Log("got 60 auto-level")
                 Dim resting As Integer = nStatus
@@ -186,13 +188,12 @@ Module BaseUnit
 
     Private Sub ShirtDone()
         nShirts += 1
-        Push(16)
-        nStatus = 17
-        nNextStatus = 0
+        ComeTo(16, 3)
     End Sub
 
-    ' The cycle: moving (52) comes to print ready (101), which comes to done (105) 3 s later;
-    ' done holds (104) for the next layer or shirt. Move Y's moving (21) comes to idle (19).
+    ' The cycle: moving (52) comes to print ready (101), which comes to done (105) 3 s after
+    ' the printer starts printing; done holds (104) for the next layer or shirt. Home (16) rests
+    ' idle at home (17). Move Y's moving (21) comes to idle (19).
     Private Sub RunCycle()
         Do
             Thread.Sleep(50)
@@ -202,15 +203,36 @@ Module BaseUnit
                     nNextStatus = 0
                     Push(reached)
                     If reached = 52 Then ComeTo(101, 1)
-                    If reached = 101 Then ComeTo(105, 3)
+                    If reached = 101 Then dReadyAt = DateTime.UtcNow
                     If reached = 105 Then
                         nLayers += 1
                         nStatus = 104
                     End If
+                    If reached = 16 Then nStatus = 17
+                ElseIf nStatus = 101 AndAlso nNextStatus = 0 AndAlso PrintStarted() Then
+                    ComeTo(105, 3)
                 End If
             End SyncLock
         Loop
     End Sub
+
+    ' A job file of any queue of the spool folder written with a Printing status since print ready.
+    Private Function PrintStarted() As Boolean
+        Dim folder As String = Environment.GetEnvironmentVariable("QMAN_SPOOL")
+        If String.IsNullOrEmpty(folder) Then folder = "spool"
+        If Not Directory.Exists(folder) Then Return False
+        For Each jobFile As String In Directory.GetFiles(folder, "*.job", SearchOption.AllDirectories)
+            Try
+                If File.GetLastWriteTimeUtc(jobFile) >= dReadyAt AndAlso File.ReadAllLines(jobFile)(1).StartsWith("Printing") Then
+                    Log("printing " & jobFile)
+                    Return True
+                End If
+            Catch ex As Exception
+                ' Written or taken away while it was read: looked at again on the next round.
+            End Try
+        Next
+        Return False
+    End Function
 
     Private Sub ComeTo(ByVal status As Integer, ByVal seconds As Integer)
         nNextStatus = status
