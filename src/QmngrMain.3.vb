@@ -33,9 +33,9 @@ Partial Public Class QmngrMain
         Dim nBytesInBuffer As Integer
         Dim nBytesRead As Integer
         nBytesInBuffer = SerialPortBase.BytesToRead
-        ' The handler only reads when the buffered count equals the current threshold. Any other
-        ' count is logged and handled below.
-        If nBytesInBuffer = SerialPortBase.ReceivedBytesThreshold Then
+        ' The handler reads everything buffered once the count reaches the current threshold. A
+        ' smaller count is logged and handled below.
+        If nBytesInBuffer >= SerialPortBase.ReceivedBytesThreshold Then
             nBytesRead = SerialPortBase.Read(RXbuffer, 0, nBytesInBuffer)
             If nBytesInBuffer = nBytesRead Then
                 If nBytesRead = 1 Then

@@ -171,8 +171,8 @@ Partial Public Class QmngrMain
             ' At most one title per job, since a paired color job adds no title of its own.
             ReDim JobTitles(nNumJobsQ1 + 1) : nNewTitleIndex = 0
         Else
-            'start at first new job
-            ptrOffset = nInsertPoint
+            'start at the first job that has no title yet
+            ptrOffset = nNumJobsQ1
             nNumJobsQ1 = ActivePrintQue1.NumberOfJobs
             ' lstJobs is not cleared on this path, so new list items line up with the new title
             ' indexes.

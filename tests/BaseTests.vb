@@ -16,6 +16,11 @@ Public Class BaseTests
             Assert.Equal("Manual 2 Pass", bench.Text("cboPass"))
             Assert.Equal("8 hours", bench.Text("cboAutoClean"))
             Assert.Matches("got 8 ping(.|\n)*got 5 version(.|\n)*got 140(.|\n)*got 53(.|\n)*got 62(.|\n)*got 31(.|\n)*got 117(.|\n)*got 150(.|\n)*got 148", bench.BaseLog())
+            ' A late reply of several bytes, come in whole while the program waits for one byte, is read.
+            Using link As New FileStream(Path.Combine(bench.Work, "base.pty"), FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+                link.Write(New Byte() {2, 140, 5, 0, 9, 0, 100}, 0, 7)
+            End Using
+            bench.WaitFor("the late totals", Function() bench.Text("lblTotalShirts") = "Total Shirts :  5")
         End Using
     End Sub
 

@@ -25,6 +25,13 @@ Public Class QueueTests
             bench.WaitFor("the new titles", Function() Items(bench, "lstJobs").Length = 4)
             Assert.Equal({"1   of Shirt1", "1   of Logo", "1   of Cap", "1   of Hat"}, Items(bench, "lstJobs"))
             Assert.Contains(bench.Seen, Function(box) box.StartsWith("Queue labeling mismatch: "))
+            ' Two jobs at once, the second still spooling: both get their titles once it has spooled.
+            bench.AddJob("PowerRIP", "Cup  (1 - white)")
+            bench.AddJob("PowerRIP", "Remote Downlevel Document")
+            bench.WaitFor("the spooling job", Function() bench.LogText().Contains("Wait : Remote Downlevel Document"))
+            Dim spooling As String = Directory.GetFiles(Path.Combine(bench.Work, "spool", "PowerRIP"), "*.job").First(Function(f) File.ReadAllText(f).StartsWith("Remote"))
+            File.WriteAllText(spooling, "Mug  (1 - color)" & vbLf & "Paused" & vbLf)
+            bench.WaitFor("the titles of both", Function() Items(bench, "lstJobs").Skip(4).SequenceEqual({"1   of Cup", "1   of Mug"}))
             bench.Ctl(Of ComboBox)("cboQueue1").SelectedIndex = 2
             Assert.Equal("1", bench.Text("lblNumJobsQ1"))
             bench.WaitFor("the other queue's title", Function() Items(bench, "lstJobs").SequenceEqual({"1   of Cap"}))
