@@ -187,7 +187,7 @@ Partial Public Class QmngrMain
                         lblPassTime.Visible = False
                         numPassTime.Visible = False
                         prgPassTime.Visible = False
-                        cParameterToSend = &H21
+                        cParameterToSend = CMD_PASS_MODE_DUAL_RAPID
                         bCmdSetParameter = True
                         My.Computer.FileSystem.WriteAllText(LogFileName, "User changed pass mode to : Dual Rapid" & vbCrLf, True)
                     Case 2
@@ -278,7 +278,7 @@ Partial Public Class QmngrMain
         If bPortOpen Then
             SerialPortBase.ReceivedBytesThreshold = 1
             If bTXavailable Then
-                SendByte(30, False)
+                SendByte(CMD_REMOTE_START, False)
                 My.Computer.FileSystem.WriteAllText(LogFileName, "Remote Start" & vbCrLf, True)
             End If
         Else
@@ -320,7 +320,7 @@ Partial Public Class QmngrMain
     End Sub
 
     Private Sub cmdNozzleCheck_Click(sender As Object, e As EventArgs) Handles cmdNozzleCheck.Click
-        ' The base's print ready then sends the check pattern to the nozzle-check queue (Case 101).
+        ' The base's print ready then sends the check pattern to the nozzle-check queue (STATUS_PRINT_READY).
         bNozzleCheckInProgress = True
         SerialPortBase.ReceivedBytesThreshold = 1
         SendByte(CMD_DO_NOZZLE_CHECK, False)

@@ -57,7 +57,7 @@ Partial Public Class QmngrMain
                                 nRetry = nRetry + 1
                                 lblPrinterStatus.Text = "Printer Status : Getting version"
                                 SerialPortBase.ReceivedBytesThreshold = 8
-                                SendByte(5, True)
+                                SendByte(CMD_GET_VER, True)
                             End If
                         ElseIf bCmdGetTotalPrints = True Then
                             If nRetry > 3 Then
@@ -72,8 +72,9 @@ Partial Public Class QmngrMain
                                 lblPrinterStatus.Text = "Printer Status : Getting prints"
                                 My.Computer.FileSystem.WriteAllText(LogFileName, "Getting Prints" & vbCrLf, True)
                                 ' This threshold equals the length checked by VerifyChkSum(7) in
-                                ' the 140 reply. Pass mode, gap and positions pair 5 with 5, and
-                                ' AHD mode and clean time pair 4 with 4. Keep each pair in step.
+                                ' the CMD_GET_TOTAL_PRINTS reply. Pass mode, gap and positions pair
+                                ' 5 with 5, and AHD mode and clean time pair 4 with 4. Keep each
+                                ' pair in step.
                                 SerialPortBase.ReceivedBytesThreshold = 7
                                 SendByte(CMD_GET_TOTAL_PRINTS, True)
                             End If
@@ -126,7 +127,7 @@ Partial Public Class QmngrMain
                                 nRetry = nRetry + 1
                                 lblPrinterStatus.Text = "Printer Status : Getting passmode"
                                 SerialPortBase.ReceivedBytesThreshold = 5
-                                SendByte(31, True)
+                                SendByte(CMD_GET_CURRENT_PASS_MODE, True)
                             End If
                         ElseIf bCmdGetAutoCleanTime = True Then
                             If nRetry > 3 Then
@@ -157,7 +158,7 @@ Partial Public Class QmngrMain
                             bCmdSetPrintPosition = False
                             TXbuffer(0) = CMD_STORE_PRINT_POSITION
                             ' Low byte first: position 1000 goes out as 232 then 3. This is the
-                            ' same order the 150 and 148 replies are decoded in.
+                            ' same order the print and AHD position replies are decoded in.
                             TXbuffer(1) = nPrintPosition Mod 256
                             TXbuffer(2) = nPrintPosition \ 256
                             SendMessage(2)
@@ -189,7 +190,7 @@ Partial Public Class QmngrMain
                                         Else
                                             nRetry = nRetry + 1
                                             SerialPortBase.ReceivedBytesThreshold = 1
-                                            SendByte(25, True)
+                                            SendByte(CMD_GET_STATUS, True)
                                             ' 16777216 is 2^24. Tries and fails restart together
                                             ' at 1, so the tries/fails ratio logged on the hourly
                                             ' tick starts over rather than mixing old and new
@@ -229,7 +230,7 @@ Partial Public Class QmngrMain
                                     Else
                                         nRetry = nRetry + 1
                                         SerialPortBase.ReceivedBytesThreshold = 1
-                                        SendByte(8, True)
+                                        SendByte(PING, True)
                                     End If
                                 Else
                                     bPortOpen = False
@@ -242,7 +243,7 @@ Partial Public Class QmngrMain
                 End If
             Else 'must be some response back. process highest levels of )
                 Select Case nStatusMessage
-                    Case 31
+                    Case CMD_GET_CURRENT_PASS_MODE
                         'getting response to CMD_GET_CURRENT_PASS_MODE
                         If VerifyChkSum(5) = True Then
                             ' Byte 3 is the pass time; it is applied only within 1..255, otherwise
@@ -254,11 +255,11 @@ Partial Public Class QmngrMain
                             Select Case RXbuffer(2)
                                 ' Modes 1 and 4 share index 0. Only mode 3 shows the pass-time
                                 ' controls, and any other value leaves the selection unchanged.
-                                Case 1, 4
+                                Case PASS_MODE_SINGLE, PASS_MODE_DUAL_MANUAL
                                     cboPass.SelectedIndex = 0
-                                Case 2
+                                Case PASS_MODE_DUAL_RAPID
                                     cboPass.SelectedIndex = 1
-                                Case 3
+                                Case PASS_MODE_DUAL_TIMED
                                     cboPass.SelectedIndex = 2
                                     lblPassTime.Visible = True
                                     numPassTime.Visible = True
@@ -276,19 +277,19 @@ Partial Public Class QmngrMain
                             ' stays set, so the request is sent again on a later tick.
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get pass mode" & vbCrLf, True)
                         End If
-                    Case 53 'getting response for request for mode inquiry read
+                    Case CMD_GET_CURRENT_AHD_MODE 'getting response for request for mode inquiry read
                         If VerifyChkSum(4) = True Then
                             bBlockCombo = True
                             Select Case RXbuffer(2)
-                                Case 17
+                                Case AHD_DISABLE
                                     cboAHDmode.SelectedIndex = 0
                                     My.Computer.FileSystem.WriteAllText(LogFileName, "AHD mode : Manual" & vbCrLf, True)
                                     lblPrinterStatus.Text = lblPrinterStatus.Text & " - OK"
-                                Case 18
+                                Case AHD_SEMIAUTOMATIC
                                     cboAHDmode.SelectedIndex = 1
                                     My.Computer.FileSystem.WriteAllText(LogFileName, "AHD mode : SemiAutomatic" & vbCrLf, True)
                                     lblPrinterStatus.Text = lblPrinterStatus.Text & " - OK"
-                                Case 19
+                                Case AHD_ENABLE_NORMAL_GAP
                                     cboAHDmode.SelectedIndex = 2
                                     My.Computer.FileSystem.WriteAllText(LogFileName, "AHD mode : Automatic" & vbCrLf, True)
                                     lblPrinterStatus.Text = lblPrinterStatus.Text & " - OK"
@@ -301,7 +302,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get AHD mode" & vbCrLf, True)
                         End If
-                    Case 5
+                    Case CMD_GET_VER
                         'getting version
                         bCmdGetVersion = False
                         ' nRetry is cleared before the model check. An unrecognised reply
@@ -323,7 +324,7 @@ Partial Public Class QmngrMain
                             bCmdGetVersion = True
                         End If
                         nStatusMessage = 0
-                    Case 25
+                    Case CMD_GET_STATUS
                         'Getting Response for request for status
                         If VerifyChkSum(4) = True Then 'this seems to be working
                             bCmdGetStatus = False
@@ -332,7 +333,7 @@ Partial Public Class QmngrMain
                             ' No vbCrLf, so successive status values are appended to one log line.
                             My.Computer.FileSystem.WriteAllText(LogFileName, "&" & Str(nCurrentStatus), True)
                         End If
-                    Case 140
+                    Case CMD_GET_TOTAL_PRINTS
                         'getting response for request for total shirts and layers
                         If VerifyChkSum(7) = True Then
                             ' Two little-endian 16-bit counters: bytes 10 and 2 give 10 + 2*256 =
@@ -349,7 +350,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get Prints" & vbCrLf, True)
                         End If
-                    Case 117
+                    Case CMD_GET_CURRENT_CLEAN_TIME
                         'getting respone for request to find out autolean time
                         If VerifyChkSum(4) = True Then
                             bBlockCombo = True
@@ -371,7 +372,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get clean time" & vbCrLf, True)
                         End If
-                    Case 150
+                    Case CMD_GET_PRINT_POSITION
                         'Getting response for print position
                         If VerifyChkSum(5) = True Then
                             nPrintPosition = RXbuffer(2) + RXbuffer(3) * 256
@@ -381,7 +382,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get print position" & vbCrLf, True)
                         End If
-                    Case 148
+                    Case CMD_GET_AHD_POSITION
                         'Getting response for AHD position
                         If VerifyChkSum(5) = True Then
                             nAHDposition = RXbuffer(2) + RXbuffer(3) * 256
@@ -392,7 +393,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on AHD position" & vbCrLf, True)
                         End If
-                    Case 62
+                    Case CMD_AHD_GET_GAP
                         'Getting response for AHD gap
                         If VerifyChkSum(5) = True Then
                             ' Out-of-range gaps are clamped to 15..250 and tmrAHDgap is started.
@@ -415,7 +416,7 @@ Partial Public Class QmngrMain
                         Else
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Checksum failed on Get Gap" & vbCrLf, True)
                         End If
-                    Case 6
+                    Case ACK
                         'ping response
                         If bConnected = False Then
                             cmdStart.BackColor = Color.FromArgb(0, 192, 0)
@@ -434,18 +435,18 @@ Partial Public Class QmngrMain
                         End If
                         nRetry = 0
                         nStatusMessage = 0
-                        ' This is the only reply that clears bCmdSetParameter, so a 6 is what
-                        ' completes a set-parameter send. cParameterToSend goes back to 8, the
+                        ' This is the only reply that clears bCmdSetParameter, so an ACK is what
+                        ' completes a set-parameter send. cParameterToSend goes back to PING, the
                         ' same byte sent as a ping.
                         bCmdSetParameter = False
-                        cParameterToSend = 8
+                        cParameterToSend = PING
                         If bTXavailable = True Then
                             lblPrinterStatus.Text = lblPrinterStatus.Text & " - OK"
                             nCntCheckPort = 4
                         Else
                             lblPrinterStatus.Text = lblPrinterStatus.Text & "."
                         End If
-                    Case 15
+                    Case NAK
                         nStatusMessage = 0
                         ' TXbuffer(0) is compared to see which request was refused. Only a refused
                         ' gap read is treated as final. For any other request the flag stays set
@@ -462,16 +463,16 @@ Partial Public Class QmngrMain
                             My.Computer.FileSystem.WriteAllText(LogFileName, "ERROR : NAK " & Str(TXbuffer(0)) & vbCrLf, True)
                         End If
                         lblDebug.Text &= "N"
-                    Case 18
+                    Case STATUS_WAITING_FOR_HOME
                         lblPrinterStatus.Text = "Printer Status : Waiting for Home"
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 21
+                    Case STATUS_Y_MOVING
                         lblPrinterStatus.Text = "Printer Status : Moving..."
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         CommunicationControlEnable(False)
-                    Case 19
+                    Case STATUS_Y_AXIS_OFF_HOME
                         lblPrinterStatus.Text = "Printer Status : Idle downrange"
                         ' States repeated by polling are logged only when nCurrentStatus changes,
                         ' so each state is logged once per entry. The cases below follow the same
@@ -484,36 +485,36 @@ Partial Public Class QmngrMain
                         CommunicationControlEnable(True)
                         ' The next status poll comes after two ticks instead of the usual reload.
                         nCntCheckPort = 2
-                    Case 16
+                    Case STATUS_Y_AXIS_IS_HOME
                         lblPrinterStatus.Text = "Printer Status : Returned Home. Ready"
                         bNozzleCheckInProgress = False
                         bCmdGetTotalPrints = True
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         CommunicationControlEnable(True)
-                        SendByte(6, False)
+                        SendByte(ACK, False)
                         ' A pass-mode change is applied only here, at home. Index 0 or 4 maps to
-                        ' CMD_PASS_MODE_DUAL_MANUAL, 1 to 33 and 2 to CMD_PASS_MODE_DUAL_TIMED.
-                        ' The parameter goes out on a following idle tick through the
-                        ' set-parameter request.
+                        ' CMD_PASS_MODE_DUAL_MANUAL, 1 to CMD_PASS_MODE_DUAL_RAPID and 2 to
+                        ' CMD_PASS_MODE_DUAL_TIMED. The parameter goes out on a following idle tick
+                        ' through the set-parameter request.
                         If bPassModeChanged = True Then
                             bPassModeChanged = False
                             Select Case cboPass.SelectedIndex
                                 Case 0, 4
                                     cParameterToSend = CMD_PASS_MODE_DUAL_MANUAL
                                 Case 1
-                                    cParameterToSend = 33
+                                    cParameterToSend = CMD_PASS_MODE_DUAL_RAPID
                                 Case 2
                                     cParameterToSend = CMD_PASS_MODE_DUAL_TIMED
                             End Select
                             bCmdSetParameter = True
                         End If
                         My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Home" & vbCrLf, True)
-                    Case 17
+                    Case STATUS_NORMAL_READY
                         lblPrinterStatus.Text = "Printer Status : Idle at Home"
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 52
+                    Case STATUS_MOVING_TO_PRINT_POSITION
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         Select Case NextRelease
@@ -549,7 +550,7 @@ Partial Public Class QmngrMain
                         End If
                         lblPrinterStatus.Text = "Printer Status : Moving..."
                         CommunicationControlEnable(False)
-                    Case 101
+                    Case STATUS_PRINT_READY
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         CommunicationControlEnable(False)
@@ -589,30 +590,30 @@ Partial Public Class QmngrMain
                                     End If
                             End Select
                         End If
-                    Case 102
+                    Case STATUS_PRINTER2_READY
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         lblPrinterStatus.Text = "Printer Status : White Print Ready Received"
                         CommunicationControlEnable(False)
-                    Case 104
+                    Case STATUS_PRINT_HOLD
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         lstJobs.Enabled = True
                         lblPrinterStatus.Text = "Printer Status : Print Holding"
                         lblDebug.Text = "H"
-                    Case 108
+                    Case STATUS_PRINT_STOP
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         lstJobs.Enabled = True
                         lblPrinterStatus.Text = "Printer Status : Printing Stopped"
                         lblDebug.Text = "]"
-                    Case 107
+                    Case STATUS_PRINT_ABORT
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         lstJobs.Enabled = True
                         lblPrinterStatus.Text = "Printer Status : Job Aborted at Printer"
                         lblDebug.Text = "/"
-                    Case 105
+                    Case STATUS_PRINT_DONE
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Done" & vbCrLf, True)
@@ -758,11 +759,11 @@ Partial Public Class QmngrMain
                                 My.Computer.FileSystem.WriteAllText(LogFileName, "WARNING : Something may have just printed from outside this app." & vbCrLf, True)
                             End If
                         End If
-                    Case 106
+                    Case STATUS_WHITE_DONE
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         lblPrinterStatus.Text = "Printer Status : White Layer Done"
-                    Case 114
+                    Case START_TIMER_ON_2ND_PASS
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         ' The pass time is sent back to the printer and also seeds the progress
@@ -773,154 +774,154 @@ Partial Public Class QmngrMain
                         tmrPass.Enabled = True
                         NextRelease = 2
                         optNextColor.Checked = True
-                    Case 103
+                    Case STATUS_PRINT_AHD
                         lblPrinterStatus.Text = "Printer Status : Platen height adjustment"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Stopped for AHD adjustment." & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 20
+                    Case STATUS_AHD_FAULT
                         lblPrinterStatus.Text = "Printer Status : AHD error, press start"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, "ERROR : AHD comm error reported by printer." & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 51
+                    Case STATUS_SLEEP_MODE
                         lblPrinterStatus.Text = "Printer Status : Sleep Mode"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Entered sleep mode" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 47
+                    Case STATUS_PRINTER_BUSY
                         lblPrinterStatus.Text = "Printer Status : Printer Busy"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Printer Busy" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 48
+                    Case STATUS_PRINTER_OFF
                         lblPrinterStatus.Text = "Printer Status : Printer Off"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Printer Off" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 49
+                    Case STATUS_RESETING_CHIPS
                         lblPrinterStatus.Text = "Printer Status : Reseting Chips"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Reseting Chips" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 50
+                    Case STATUS_CLEANING
                         lblPrinterStatus.Text = "Printer Status : Cleaning Cycle"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Cleaning Cycle" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 200
+                    Case STATUS_ERROR_EPSON_CHIP_RESET_FAIL
                         lblPrinterStatus.Text = "Printer Status : Chip reset fail"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Chip reset fail" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 201
+                    Case STATUS_ERROR_EPSON_SCRIPT_1
                         lblPrinterStatus.Text = "Printer Status : 2nd Chip Reset"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - 2nd Chip Reset" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 202
+                    Case STATUS_ERROR_EPSON_SCRIPT_2
                         lblPrinterStatus.Text = "Printer Status : Epson script error 2"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Epson script error 2" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 203
+                    Case STATUS_ERROR_EPSON_SCRIPT_3
                         lblPrinterStatus.Text = "Printer Status : Epson script error 3"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Epson script error 3" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 204
+                    Case STATUS_ERROR_EPSON_SCRIPT_4
                         lblPrinterStatus.Text = "Printer Status : Epson script error 4"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Epson script error 4" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 205
+                    Case STATUS_ERROR_EPSON_POWER_CYCLE
                         lblPrinterStatus.Text = "Printer Status : Power Cycle"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Power Cycle" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 210
+                    Case STATUS_ERROR_PLATEN_OBSTRUCTION
                         lblPrinterStatus.Text = "Printer Status : Platen Obstruction"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, "Platen Obstruction" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 211
+                    Case STATUS_ERROR_TIMEOUT_HEAD_OFF
                         lblPrinterStatus.Text = "Printer Status : Timeout, head off"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Timeout, head off" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 212
+                    Case STATUS_ERROR_TIMEOUT_PRINTER_OFF
                         lblPrinterStatus.Text = "Printer Status : Timeout, printer off"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Timeout, printer off" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 209
+                    Case STATUS_TICK_HOURLY
                         lblPrinterStatus.Text = "Printer Status : Hourly Tick"
                         ' Format "f" gives two decimals: 1200 tries and 3 fails logs 400.00.
                         ' nCurrentStatus is left alone, so this tick does not disturb change-based
                         ' logging.
                         My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Hourly Tick " & Format(nStatusTrys / nStatusFails, "f") & vbCrLf, True)
                         nStatusMessage = 0
-                    Case 213
+                    Case STATUS_ERROR_CCHIP_FAIL
                         lblPrinterStatus.Text = "Printer Status : Epson Error"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Epson Error" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 214
+                    Case STATUS_ERROR_CCHIP_SERVICECNT
                         lblPrinterStatus.Text = "Printer Status : Epson Service Counter"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Epson Service Counter" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 215
+                    Case STATUS_ERROR_SERVO_FAULT
                         lblPrinterStatus.Text = "Printer Status : Servo Fault"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Servo Fault" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 216
+                    Case STATUS_ERROR_FEED
                         lblPrinterStatus.Text = "Printer Status : Y feed ERROR"
                         If nCurrentStatus <> nStatusMessage Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Y feed ERROR" & vbCrLf, True)
                         End If
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
-                    Case 115
+                    Case RESET_TIMER_MODULE
                         nStatusMessage = 0
                     Case 255
                         If bTXavailable = True Then
@@ -928,7 +929,7 @@ Partial Public Class QmngrMain
                             ' not reset on this path, so the fifth consecutive miss logs the
                             ' printer as off, once. After that the poll countdown uses the longer
                             ' reload.
-                            If TXbuffer(0) = 25 Then
+                            If TXbuffer(0) = CMD_GET_STATUS Then
                                 nCntCheckPort = 4
                                 nStatusFails = nStatusFails + 1
                                 If nCurrentStatus <> 255 Then
@@ -968,12 +969,12 @@ Partial Public Class QmngrMain
         Else
             'not bPortOpen cases
             If SerialPortBase.IsOpen = True Then 'port is open but not connected yet
-                ' Port found open: nRetry restarts and the first ping (8) goes out with a one-byte
+                ' Port found open: nRetry restarts and the first PING goes out with a one-byte
                 ' threshold.
                 bPortOpen = True
                 nRetry = 0
                 SerialPortBase.ReceivedBytesThreshold = 1
-                SendByte(8, True)
+                SendByte(PING, True)
                 lblBaseVer.Text = "USB Port found. Pinging base ..."
                 lblPrinterStatus.Text = "Printer Status : Waiting for response"
             Else
