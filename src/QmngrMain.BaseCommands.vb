@@ -40,7 +40,7 @@ Partial Public Class QmngrMain
                 lblDebug.Text &= "N"
             Else
                 lblDebug.Text &= "R"
-                NextRelease = 0
+                NextRelease = Q_UNDETERMINED
                 optNextWhite.Checked = False
                 optNextColor.Checked = False
                 nTitleSelected = 0
@@ -48,7 +48,7 @@ Partial Public Class QmngrMain
                 If JobTitles(nTitleSelected).ColorJob >= 0 Then
                     numColorCnt.Value = JobTitles(nTitleSelected).NumCopies
                     JobArrayQ1(JobTitles(nTitleSelected).ColorJob).Countdown = CInt(numColorCnt.Value)
-                    NextRelease = 2
+                    NextRelease = Q_COLOR
                     optNextColor.Checked = True
                 End If
                 ' This runs after the colour check, so white overrides colour. When a title has
@@ -56,12 +56,12 @@ Partial Public Class QmngrMain
                 If JobTitles(nTitleSelected).WhiteJob >= 0 Then
                     numWhiteCnt.Value = JobTitles(nTitleSelected).NumCopies
                     JobArrayQ1(JobTitles(nTitleSelected).WhiteJob).Countdown = CInt(numWhiteCnt.Value)
-                    NextRelease = 1
+                    NextRelease = Q_WHITE
                     optNextWhite.Checked = True
                 End If
             End If
 
-            If NextRelease <> 0 Then
+            If NextRelease <> Q_UNDETERMINED Then
                 lblDebug.Text &= "F"
                 TXbuffer(0) = CMD_SHIRT_DONE_W_NAME
                 ' 1 releases the white job and 2 releases the colour job. The title characters

@@ -313,9 +313,9 @@ Partial Public Class QmngrMain
     Private Sub cmdTest_Click(sender As System.Object, e As System.EventArgs) Handles cmdTest.Click
         ' Debugging: releases the next layer as a print ready does.
         Select Case NextRelease
-            Case 1
+            Case Q_WHITE
                 TryReleaseQ1()
-            Case 2
+            Case Q_COLOR
                 TryReleaseQ2()
         End Select
     End Sub
@@ -511,7 +511,7 @@ Partial Public Class QmngrMain
             cboJobInQ2.Items.Clear()
             cboJobInQ1.Text = ""
             cboJobInQ2.Text = ""
-            NextRelease = 0
+            NextRelease = Q_UNDETERMINED
             optNextWhite.Checked = False
             optNextColor.Checked = False
             nTitleSelected = 0
@@ -528,21 +528,21 @@ Partial Public Class QmngrMain
     Private Sub optNextWhite_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles optNextWhite.CheckedChanged
         If optNextWhite.Checked = True Then
             If cboJobInQ1.SelectedIndex >= 0 Then
-                NextRelease = 1
+                NextRelease = Q_WHITE
                 optNextColor.Checked = False
             Else
                 ' The radio is refused when its list has no selected job. Unchecking it fires this
                 ' handler again with Checked False, and NextRelease is already 0, so nothing more
                 ' changes.
-                NextRelease = 0
+                NextRelease = Q_UNDETERMINED
                 optNextWhite.Checked = False
             End If
         Else
             ' Unchecking the other radio also raises its CheckedChanged. That handler only clears
             ' NextRelease when it owns the current value (2), so the white choice made here
             ' survives.
-            If NextRelease = 1 Then
-                NextRelease = 0
+            If NextRelease = Q_WHITE Then
+                NextRelease = Q_UNDETERMINED
                 optNextColor.Checked = False
             End If
         End If
@@ -551,15 +551,15 @@ Partial Public Class QmngrMain
     Private Sub optNextColor_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles optNextColor.CheckedChanged
         If optNextColor.Checked = True Then
             If cboJobInQ2.SelectedIndex >= 0 Then
-                NextRelease = 2
+                NextRelease = Q_COLOR
                 optNextWhite.Checked = False
             Else
-                NextRelease = 0
+                NextRelease = Q_UNDETERMINED
                 optNextColor.Checked = False
             End If
         Else
-            If NextRelease = 2 Then
-                NextRelease = 0
+            If NextRelease = Q_COLOR Then
+                NextRelease = Q_UNDETERMINED
                 optNextWhite.Checked = False
             End If
         End If
@@ -614,7 +614,7 @@ Partial Public Class QmngrMain
                     My.Computer.FileSystem.WriteAllText(LogFileName, "tmrSpool. Advance" + vbCrLf, True)
                 Else
                     SendByte(CMD_SHIRT_DONE, False)
-                    NextRelease = 1
+                    NextRelease = Q_WHITE
                     optNextWhite.Checked = True
                     My.Computer.FileSystem.WriteAllText(LogFileName, "tmrSpool. Send CMD_SHIRT_DONE" + vbCrLf, True)
                 End If
@@ -637,7 +637,7 @@ Partial Public Class QmngrMain
 
     Private Sub tmrScript_Tick(sender As System.Object, e As System.EventArgs) Handles tmrScript.Tick
         Select Case ScriptCommand
-            Case 1
+            Case COMMAND_PAUSE
                 ' A small state machine for aborting a job, run once per tick. State 1 waits for
                 ' Printing and then pauses the job. State 3 waits for Paused and then cancels it.
                 ' State 4 waits for Completed and then resumes it. State 5 waits for Completed
@@ -646,20 +646,20 @@ Partial Public Class QmngrMain
                 ' zero jumps to state 6.
                 If JobPrinting.JobStatus And PrintJobStatus.Printing Then
                     JobPrinting.Pause()
-                    ScriptCommand = 3
+                    ScriptCommand = COMMAND_CANCEL
                     ScriptTimeout = SHIRT_STATUS_WHITE_START
                     lblDebug.Text = lblDebug.Text + "p"
                 Else
                     ScriptTimeout -= 1
                     If ScriptTimeout = 0 Then
-                        ScriptCommand = 6
+                        ScriptCommand = COMMAND_FAIL
                     End If
                 End If
 
-            Case 3
+            Case COMMAND_CANCEL
                 If JobPrinting.JobStatus And PrintJobStatus.Paused Then
                     JobPrinting.Cancel()
-                    ScriptCommand = 4
+                    ScriptCommand = COMMAND_RESUME
                     ' The wait for Completed after the cancel is limited to 45 ticks, not
                     ' SHIRT_STATUS_WHITE_START.
                     ScriptTimeout = 45
@@ -667,50 +667,50 @@ Partial Public Class QmngrMain
                 Else
                     ScriptTimeout -= 1
                     If ScriptTimeout = 0 Then
-                        ScriptCommand = 6
+                        ScriptCommand = COMMAND_FAIL
                     End If
                 End If
 
-            Case 4
+            Case COMMAND_RESUME
                 If JobPrinting.JobStatus And PrintJobStatus.Completed Then
                     JobPrinting.Resume()
                     ScriptTimeout = SHIRT_STATUS_WHITE_START
-                    ScriptCommand = 5
+                    ScriptCommand = COMMAND_PARK_HEAD
                     lblDebug.Text = lblDebug.Text + "u"
                 Else
                     ScriptTimeout -= 1
                     If ScriptTimeout = 0 Then
-                        ScriptCommand = 6
+                        ScriptCommand = COMMAND_FAIL
                     End If
                 End If
 
-            Case 5
+            Case COMMAND_PARK_HEAD
                 ' This test needs JobStatus to equal Completed exactly, while the earlier states
                 ' only test whether their flag bit is set. Any other status bit still present
                 ' keeps the script waiting here until the timeout runs out.
                 If JobPrinting.JobStatus = PrintJobStatus.Completed Then
                     SendByte(CMD_MOVE_HEAD_BACK_HOME, False)
                     ScriptTimeout = 1
-                    ScriptCommand = 0
+                    ScriptCommand = COMMAND_END
                     lblDebug.Text = lblDebug.Text + "*"
                     lblPrinterStatus.Text = "Printer Status : Job has finished aborting and is ready to print again"
                     My.Computer.FileSystem.WriteAllText(LogFileName, "Job has finished aborting and is ready to print again" + vbCrLf, True)
                 Else
                     ScriptTimeout -= 1
                     If ScriptTimeout = 0 Then
-                        ScriptCommand = 6
+                        ScriptCommand = COMMAND_FAIL
                     End If
                 End If
 
-            Case 0
+            Case COMMAND_END
                 tmrScript.Enabled = False
                 lblDebug.Text = lblDebug.Text + "E"
 
-            Case 6
+            Case COMMAND_FAIL
                 SendByte(CMD_MOVE_HEAD_BACK_HOME, False)
                 ' State 0 runs on the next tick, so the timer is turned off one interval after the
                 ' head-home command.
-                ScriptCommand = 0
+                ScriptCommand = COMMAND_END
                 lblDebug.Text = lblDebug.Text + "*Fail"
                 lblPrinterStatus.Text = "Printer Status : Job has failed abort. Sending head home"
                 My.Computer.FileSystem.WriteAllText(LogFileName, "ERROR : Job has failed abort. Sending head home." + vbCrLf, True)

@@ -518,17 +518,17 @@ Partial Public Class QmngrMain
                         nCurrentStatus = nStatusMessage
                         nStatusMessage = 0
                         Select Case NextRelease
-                            Case 0
+                            Case Q_UNDETERMINED
                                 optNextColor.Checked = False
                                 optNextWhite.Checked = False
-                            Case 1
+                            Case Q_WHITE
                                 optNextWhite.Checked = True
-                            Case 2
+                            Case Q_COLOR
                                 optNextColor.Checked = True
                         End Select
                         ' Sent only when titles are loaded, a title is selected and the next layer
                         ' is known.
-                        If nNumberOfTitles > 0 And nTitleSelected >= 0 And NextRelease <> 0 Then
+                        If nNumberOfTitles > 0 And nTitleSelected >= 0 And NextRelease <> Q_UNDETERMINED Then
                             TXbuffer(0) = CMD_JOB_DATA
                             TXbuffer(2) = NextRelease
                             ' Layout is [0] CMD_JOB_DATA, [1] length, [2] NextRelease, then the
@@ -572,9 +572,9 @@ Partial Public Class QmngrMain
                             End If
                         Else
                             Select Case NextRelease
-                                Case 0
+                                Case Q_UNDETERMINED
                                     lblPrinterStatus.Text = "Printer Status : Print Ready but layer undetermined"
-                                Case 1
+                                Case Q_WHITE
                                     ' A job index below zero means the title has no job for that
                                     ' layer, so nothing is released.
                                     If JobTitles(nTitleSelected).WhiteJob >= 0 Then
@@ -582,7 +582,7 @@ Partial Public Class QmngrMain
                                     Else
                                         MsgBox("No white job for this title.", MsgBoxStyle.OkOnly, "Release Ignored")
                                     End If
-                                Case 2
+                                Case Q_COLOR
                                     If JobTitles(nTitleSelected).ColorJob >= 0 Then
                                         TryReleaseQ2()
                                     Else
@@ -629,12 +629,12 @@ Partial Public Class QmngrMain
                             ' without counting the shirt. The next completion takes the Else, sets
                             ' it True and counts the shirt. So the color countdown drops once per
                             ' two color passes.
-                            If JobTitles(nTitleSelected).ShirtStatus = 31 Or JobTitles(nTitleSelected).ShirtStatus = 32 Then
-                                JobTitles(nTitleSelected).ShirtStatus = 33
+                            If JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_PRINTING Or JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_FINISHING Then
+                                JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_DONE
                                 lblDebug.Text &= "C"
                                 If b2ndPass AndAlso JobTitles(nTitleSelected).rapid2ndColor Then
                                     lblDebug.Text &= "2"
-                                    NextRelease = 2
+                                    NextRelease = Q_COLOR
                                     optNextColor.Checked = True
                                     SendByte(CMD_FORCED_RAPID2ND_PASS, False)
                                     b2ndPass = False
@@ -670,16 +670,16 @@ Partial Public Class QmngrMain
                                             ' color.
                                             If JobTitles(nTitleSelected).WhiteJob >= 0 Then
                                                 If JobArrayQ1(JobTitles(nTitleSelected).WhiteJob).Countdown > 0 Then
-                                                    NextRelease = 1
+                                                    NextRelease = Q_WHITE
                                                     optNextWhite.Checked = True
                                                     lblDebug.Text &= "w"
                                                 Else
-                                                    NextRelease = 2
+                                                    NextRelease = Q_COLOR
                                                     optNextColor.Checked = True
                                                     lblDebug.Text &= "c"
                                                 End If
                                             Else
-                                                NextRelease = 2
+                                                NextRelease = Q_COLOR
                                                 optNextColor.Checked = True
                                                 lblDebug.Text &= "o"
                                             End If
@@ -717,7 +717,7 @@ Partial Public Class QmngrMain
                                             Else
                                                 SendByte(CMD_SHIRT_DONE, False)
                                                 lblDebug.Text &= "D"
-                                                NextRelease = 1
+                                                NextRelease = Q_WHITE
                                                 optNextWhite.Checked = True
                                                 lblDebug.Text &= "w"
                                             End If
@@ -743,12 +743,12 @@ Partial Public Class QmngrMain
                                             Else
                                                 SendByte(CMD_NEXT_LAYER, False)
                                             End If
-                                            NextRelease = 2
+                                            NextRelease = Q_COLOR
                                             optNextColor.Checked = True
                                         End If
                                     End If
                                 Else
-                                    NextRelease = 0
+                                    NextRelease = Q_UNDETERMINED
                                     optNextWhite.Checked = False
                                     optNextColor.Checked = False
                                     MsgBox("Auto advance has failed due to unknown status. help!", MsgBoxStyle.OkOnly, "Undetermined State")
@@ -772,7 +772,7 @@ Partial Public Class QmngrMain
                         prgPassTime.Maximum = numPassTime.Value
                         nSecondPassTimer = numPassTime.Value
                         tmrPass.Enabled = True
-                        NextRelease = 2
+                        NextRelease = Q_COLOR
                         optNextColor.Checked = True
                     Case STATUS_PRINT_AHD
                         lblPrinterStatus.Text = "Printer Status : Platen height adjustment"

@@ -65,7 +65,7 @@ Partial Public Class QmngrMain
             numCopies.Enabled = False
             numWhiteCnt.Enabled = False
             numColorCnt.Enabled = False
-            NextRelease = 0
+            NextRelease = Q_UNDETERMINED
             optNextWhite.Checked = False
             optNextColor.Checked = False
             nTitleSelected = 0
@@ -107,7 +107,7 @@ Partial Public Class QmngrMain
                 JobArrayQ1(ptrOffset).JobName = jobInfo.Name
                 JobArrayQ1(ptrOffset).Countdown = 1
                 cboJobInQ1.Items.Add(jobInfo.Name)
-                JobArrayQ1(ptrOffset).Layer = 0
+                JobArrayQ1(ptrOffset).Layer = LAYER_UNKNOWN
                 cboJobInQ2.Items.Add(jobInfo.Name)
 
                 ' Names containing "Local Job" have their image name start at character 11; others
@@ -121,16 +121,16 @@ Partial Public Class QmngrMain
                 nInStrValue = InStr(JobArrayQ1(ptrOffset).JobName, "- white)")
                 ' A marker at position 1 is not counted, because there would be no name before it.
                 If nInStrValue > 1 Then
-                    JobArrayQ1(ptrOffset).Layer = 1
+                    JobArrayQ1(ptrOffset).Layer = LAYER_1_WHITE
                 Else
                     nInStrValue = InStr(JobArrayQ1(ptrOffset).JobName, "- color)")
                     If nInStrValue > 1 Then
                         ' "2 - color)" marks the second layer of a white/color pair (Layer 3). Any
                         ' other "- color)" job becomes a color-only title (Layer 2).
                         If InStr(JobArrayQ1(ptrOffset).JobName, "2 - color)") <> 0 Then
-                            JobArrayQ1(ptrOffset).Layer = 3
+                            JobArrayQ1(ptrOffset).Layer = LAYER_2_COLOR
                         Else
-                            JobArrayQ1(ptrOffset).Layer = 2
+                            JobArrayQ1(ptrOffset).Layer = LAYER_1_COLOR
                         End If
                     End If
                 End If
@@ -147,11 +147,11 @@ Partial Public Class QmngrMain
                     JobArrayQ1(ptrOffset).ImageName = Mid(JobArrayQ1(ptrOffset).JobName, nImagemode)
                 End If
 
-                If JobArrayQ1(ptrOffset).Layer = 1 Then
+                If JobArrayQ1(ptrOffset).Layer = LAYER_1_WHITE Then
                     My.Computer.FileSystem.WriteAllText(LogFileName, "  " & JobArrayQ1(ptrOffset).ImageName & ", white" & vbCrLf, True)
-                ElseIf JobArrayQ1(ptrOffset).Layer = 2 Then
+                ElseIf JobArrayQ1(ptrOffset).Layer = LAYER_1_COLOR Then
                     My.Computer.FileSystem.WriteAllText(LogFileName, "  " & JobArrayQ1(ptrOffset).ImageName & ", color" & vbCrLf, True)
-                ElseIf JobArrayQ1(ptrOffset).Layer = 3 Then
+                ElseIf JobArrayQ1(ptrOffset).Layer = LAYER_2_COLOR Then
                     My.Computer.FileSystem.WriteAllText(LogFileName, "  " & JobArrayQ1(ptrOffset).ImageName & ", color, dual" & vbCrLf, True)
                 Else
                     My.Computer.FileSystem.WriteAllText(LogFileName, "  " & JobArrayQ1(ptrOffset).ImageName & ", unknown" & vbCrLf, True)
@@ -183,7 +183,7 @@ Partial Public Class QmngrMain
         lblNumJobsQ2.Text = CStr(nNumJobsQ1)        ' How many total titles from get job
 
         While ptrOffset < nNumJobsQ1
-            If JobArrayQ1(ptrOffset).Layer = 1 Then
+            If JobArrayQ1(ptrOffset).Layer = LAYER_1_WHITE Then
                 JobTitles(nNewTitleIndex).ColorJob = -1
 
                 JobTitles(nNewTitleIndex).WhiteJob = ptrOffset
@@ -192,7 +192,7 @@ Partial Public Class QmngrMain
                 lstJobs.Items.Add("1   of " & JobTitles(nNewTitleIndex).ImageTitle)
                 JobArrayQ1(ptrOffset).Countdown = 1
                 nNewTitleIndex += 1
-            ElseIf JobArrayQ1(ptrOffset).Layer = 2 Then
+            ElseIf JobArrayQ1(ptrOffset).Layer = LAYER_1_COLOR Then
                 JobTitles(nNewTitleIndex).ColorJob = ptrOffset
 
                 JobTitles(nNewTitleIndex).WhiteJob = -1
@@ -202,12 +202,12 @@ Partial Public Class QmngrMain
                 JobArrayQ1(ptrOffset).Countdown = 1
                 nNewTitleIndex += 1
                 ' assume 2nd layer with a prior first layer
-            ElseIf JobArrayQ1(ptrOffset).Layer = 3 Then
+            ElseIf JobArrayQ1(ptrOffset).Layer = LAYER_2_COLOR Then
                 '  have a color job, next job will be white
                 '  note that the case when another job is behind this job will be handled at shirt complete
                 '  not first time through
                 If ptrOffset > 0 Then
-                    If JobArrayQ1(ptrOffset - 1).Layer = 1 Then
+                    If JobArrayQ1(ptrOffset - 1).Layer = LAYER_1_WHITE Then
                         If JobArrayQ1(ptrOffset).ImageName = JobArrayQ1(ptrOffset - 1).ImageName Then
                             ' Pairing needs three things: the job just before is white, it has the
                             ' same image name, and the last title was built from that white job.
@@ -231,7 +231,7 @@ Partial Public Class QmngrMain
                                     End If
                                     ' the last job in the queue was still spooling after the white layer printed
                                     If ptrOffset = nNumJobsQ1 - 1 And bWaitingAfterWhite Then
-                                        NextRelease = 2
+                                        NextRelease = Q_COLOR
                                         optNextColor.Checked = True
                                         SendByte(CMD_NEXT_LAYER, False)    ' Send CMD_NEXT_LAYER, do not increment
                                         bWaitingAfterWhite = False

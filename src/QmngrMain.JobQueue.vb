@@ -218,7 +218,7 @@ Partial Public Class QmngrMain
                     ' before LastQ2JobStatus is updated below.
                     If (LastQ2JobStatus And PrintJobStatus.Printing) = PrintJobStatus.Printing Then
                         If (CurrentJobInQ2.JobStatus And PrintJobStatus.Printing) = 0 Then
-                            JobTitles(nTitleSelected).ShirtStatus = 32
+                            JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_FINISHING
                             lblPrinterStatus.Text = "Printer Status : Color job finishing up"
                         End If
                     End If
@@ -235,7 +235,7 @@ Partial Public Class QmngrMain
                         b = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Printed) Then
-                        If JobTitles(nTitleSelected).ShirtStatus = 33 Then
+                        If JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_DONE Then
                             lblJobStatus2.BackColor = Color.Gold
                         Else
                             lblJobStatus2.BackColor = Color.LimeGreen
@@ -268,7 +268,7 @@ Partial Public Class QmngrMain
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Printing"
                         lblPrinterStatus.Text = "Printer Status : Printing Color"
-                        JobTitles(nTitleSelected).ShirtStatus = 31
+                        JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_PRINTING
                         b = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Spooling) Then
@@ -474,12 +474,12 @@ Partial Public Class QmngrMain
                 ' With a colour job present, colour is marked as next. A white job set below takes
                 ' over as next.
                 numColorCnt.Value = JobArrayQ1(JobTitles(nTitleSelected).ColorJob).Countdown
-                NextRelease = 2
+                NextRelease = Q_COLOR
                 optNextColor.Checked = True
             End If
             ' Assigning SelectedIndex raises cboJobInQ1_SelectedIndexChanged, which sets
             ' CurrentJobInQ1. The white job is handled after the colour job, so a title with both
-            ' ends with NextRelease = 1 and white is released first.
+            ' ends with NextRelease = Q_WHITE and white is released first.
             cboJobInQ1.SelectedIndex = JobTitles(nTitleSelected).WhiteJob
             If JobTitles(nTitleSelected).WhiteJob = -1 Then
                 cboJobInQ1.SelectedIndex = -1
@@ -489,7 +489,7 @@ Partial Public Class QmngrMain
                 numWhiteCnt.Value = 0
             Else
                 numWhiteCnt.Value = JobArrayQ1(JobTitles(nTitleSelected).WhiteJob).Countdown
-                NextRelease = 1
+                NextRelease = Q_WHITE
                 optNextWhite.Checked = True
             End If
         End If
