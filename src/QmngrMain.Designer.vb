@@ -101,9 +101,9 @@ Partial Class QmngrMain
         '
         'lblBaseVer
         '
-        Me.lblBaseVer.Location = New System.Drawing.Point(18, STATUS_AHD_FAULT)
+        Me.lblBaseVer.Location = New System.Drawing.Point(18, 20)
         Me.lblBaseVer.Name = "lblBaseVer"
-        Me.lblBaseVer.Size = New System.Drawing.Size(377, STATUS_Y_MOVING)
+        Me.lblBaseVer.Size = New System.Drawing.Size(377, 21)
         Me.lblBaseVer.TabIndex = 0
         Me.lblBaseVer.Text = "Connecting..."
         Me.lblBaseVer.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -112,16 +112,16 @@ Partial Class QmngrMain
         '
         Me.lblPrinterStatus.Location = New System.Drawing.Point(18, 50)
         Me.lblPrinterStatus.Name = "lblPrinterStatus"
-        Me.lblPrinterStatus.Size = New System.Drawing.Size(403, STATUS_Y_MOVING)
+        Me.lblPrinterStatus.Size = New System.Drawing.Size(403, 21)
         Me.lblPrinterStatus.TabIndex = 1
         Me.lblPrinterStatus.Text = "Printer Status : Unknown"
         Me.lblPrinterStatus.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'lblTotalShirts
         '
-        Me.lblTotalShirts.Location = New System.Drawing.Point(NAK, 166)
+        Me.lblTotalShirts.Location = New System.Drawing.Point(15, 166)
         Me.lblTotalShirts.Name = "lblTotalShirts"
-        Me.lblTotalShirts.Size = New System.Drawing.Size(TIMER_COMM_RELOAD, STATUS_Y_MOVING)
+        Me.lblTotalShirts.Size = New System.Drawing.Size(250, 21)
         Me.lblTotalShirts.TabIndex = 2
         Me.lblTotalShirts.Text = "Total Shirts : "
         Me.lblTotalShirts.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -129,25 +129,25 @@ Partial Class QmngrMain
         'cboAHDmode
         '
         Me.cboAHDmode.FormattingEnabled = True
-        Me.cboAHDmode.Location = New System.Drawing.Point(300, CMD_MOVE_HEAD_OUT)
+        Me.cboAHDmode.Location = New System.Drawing.Point(300, 80)
         Me.cboAHDmode.Name = "cboAHDmode"
-        Me.cboAHDmode.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cboAHDmode.Size = New System.Drawing.Size(95, 21)
         Me.cboAHDmode.TabIndex = 3
         '
         'lblAHDmode
         '
-        Me.lblAHDmode.Location = New System.Drawing.Point(STATUS_ERROR_SERVO_FAULT, CMD_MOVE_HEAD_OUT)
+        Me.lblAHDmode.Location = New System.Drawing.Point(215, 80)
         Me.lblAHDmode.Name = "lblAHDmode"
-        Me.lblAHDmode.Size = New System.Drawing.Size(CMD_MOVE_HEAD_OUT, STATUS_Y_MOVING)
+        Me.lblAHDmode.Size = New System.Drawing.Size(80, 21)
         Me.lblAHDmode.TabIndex = 4
         Me.lblAHDmode.Text = "AHD Mode :"
         Me.lblAHDmode.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
         'lblAHDgap
         '
-        Me.lblAHDgap.Location = New System.Drawing.Point(STATUS_ERROR_SERVO_FAULT, 110)
+        Me.lblAHDgap.Location = New System.Drawing.Point(215, 110)
         Me.lblAHDgap.Name = "lblAHDgap"
-        Me.lblAHDgap.Size = New System.Drawing.Size(CMD_MOVE_HEAD_OUT, STATUS_Y_MOVING)
+        Me.lblAHDgap.Size = New System.Drawing.Size(80, 21)
         Me.lblAHDgap.TabIndex = 5
         Me.lblAHDgap.Text = "AHD Gap :"
         Me.lblAHDgap.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -155,27 +155,27 @@ Partial Class QmngrMain
         'numAHDgap
         '
         Me.numAHDgap.Location = New System.Drawing.Point(300, 110)
-        Me.numAHDgap.Maximum = New Decimal(New Integer() {TIMER_COMM_RELOAD, 0, 0, 0})
-        Me.numAHDgap.Minimum = New Decimal(New Integer() {NAK, 0, 0, 0})
+        Me.numAHDgap.Maximum = New Decimal(New Integer() {250, 0, 0, 0})
+        Me.numAHDgap.Minimum = New Decimal(New Integer() {15, 0, 0, 0})
         Me.numAHDgap.Name = "numAHDgap"
-        Me.numAHDgap.Size = New System.Drawing.Size(95, STATUS_AHD_FAULT)
+        Me.numAHDgap.Size = New System.Drawing.Size(95, 20)
         Me.numAHDgap.TabIndex = 6
-        Me.numAHDgap.Value = New Decimal(New Integer() {NAK, 0, 0, 0})
+        Me.numAHDgap.Value = New Decimal(New Integer() {15, 0, 0, 0})
         '
         'cmdAutoLevel
         '
-        Me.cmdAutoLevel.Location = New System.Drawing.Point(300, CMD_GET_TOTAL_PRINTS)
+        Me.cmdAutoLevel.Location = New System.Drawing.Point(300, 140)
         Me.cmdAutoLevel.Name = "cmdAutoLevel"
-        Me.cmdAutoLevel.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cmdAutoLevel.Size = New System.Drawing.Size(95, 21)
         Me.cmdAutoLevel.TabIndex = 7
         Me.cmdAutoLevel.Text = "Auto Level"
         Me.cmdAutoLevel.UseVisualStyleBackColor = True
         '
         'lblPass
         '
-        Me.lblPass.Location = New System.Drawing.Point(6, CMD_MOVE_HEAD_OUT)
+        Me.lblPass.Location = New System.Drawing.Point(6, 80)
         Me.lblPass.Name = "lblPass"
-        Me.lblPass.Size = New System.Drawing.Size(100, STATUS_Y_MOVING)
+        Me.lblPass.Size = New System.Drawing.Size(100, 21)
         Me.lblPass.TabIndex = 8
         Me.lblPass.Text = "Dual Pass Mode :"
         Me.lblPass.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -183,17 +183,17 @@ Partial Class QmngrMain
         'cboPass
         '
         Me.cboPass.FormattingEnabled = True
-        Me.cboPass.Location = New System.Drawing.Point(112, CMD_MOVE_HEAD_OUT)
+        Me.cboPass.Location = New System.Drawing.Point(112, 80)
         Me.cboPass.Name = "cboPass"
-        Me.cboPass.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cboPass.Size = New System.Drawing.Size(95, 21)
         Me.cboPass.TabIndex = 9
         '
         'lblAutoClean
         '
         Me.lblAutoClean.Location = New System.Drawing.Point(6, 110)
         Me.lblAutoClean.Name = "lblAutoClean"
-        Me.lblAutoClean.Size = New System.Drawing.Size(100, STATUS_Y_MOVING)
-        Me.lblAutoClean.TabIndex = SHIRT_STATUS_WHITE_START
+        Me.lblAutoClean.Size = New System.Drawing.Size(100, 21)
+        Me.lblAutoClean.TabIndex = 10
         Me.lblAutoClean.Text = "Auto Clean Times :"
         Me.lblAutoClean.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -202,15 +202,15 @@ Partial Class QmngrMain
         Me.cboAutoClean.FormattingEnabled = True
         Me.cboAutoClean.Location = New System.Drawing.Point(112, 110)
         Me.cboAutoClean.Name = "cboAutoClean"
-        Me.cboAutoClean.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
-        Me.cboAutoClean.TabIndex = SHIRT_STATUS_WHITE_PRINTING
+        Me.cboAutoClean.Size = New System.Drawing.Size(95, 21)
+        Me.cboAutoClean.TabIndex = 11
         '
         'cmdMaintainGo
         '
         Me.cmdMaintainGo.Location = New System.Drawing.Point(455, 170)
         Me.cmdMaintainGo.Name = "cmdMaintainGo"
-        Me.cmdMaintainGo.Size = New System.Drawing.Size(CMD_NEXT_LAYER, STATUS_Y_MOVING)
-        Me.cmdMaintainGo.TabIndex = SHIRT_STATUS_WHITE_FINISHING
+        Me.cmdMaintainGo.Size = New System.Drawing.Size(65, 21)
+        Me.cmdMaintainGo.TabIndex = 12
         Me.cmdMaintainGo.Text = "GO"
         Me.cmdMaintainGo.UseVisualStyleBackColor = True
         '
@@ -218,8 +218,8 @@ Partial Class QmngrMain
         '
         Me.cmdConfig.Location = New System.Drawing.Point(440, 110)
         Me.cmdConfig.Name = "cmdConfig"
-        Me.cmdConfig.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
-        Me.cmdConfig.TabIndex = SHIRT_STATUS_WHITE_DONE
+        Me.cmdConfig.Size = New System.Drawing.Size(95, 21)
+        Me.cmdConfig.TabIndex = 13
         Me.cmdConfig.Text = "Configuration"
         Me.cmdConfig.UseVisualStyleBackColor = True
         '
@@ -227,10 +227,10 @@ Partial Class QmngrMain
         '
         Me.cmdStart.BackColor = System.Drawing.Color.FromArgb(CType(CType(0, Byte), Integer), CType(CType(192, Byte), Integer), CType(CType(0, Byte), Integer))
         Me.cmdStart.FlatStyle = System.Windows.Forms.FlatStyle.Popup
-        Me.cmdStart.Location = New System.Drawing.Point(440, STATUS_AHD_FAULT)
+        Me.cmdStart.Location = New System.Drawing.Point(440, 20)
         Me.cmdStart.Name = "cmdStart"
-        Me.cmdStart.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
-        Me.cmdStart.TabIndex = SHIRT_STATUS_WHITE_ABORTING
+        Me.cmdStart.Size = New System.Drawing.Size(95, 21)
+        Me.cmdStart.TabIndex = 14
         Me.cmdStart.Text = "Start"
         Me.tipHelp.SetToolTip(Me.cmdStart, "Hello")
         Me.cmdStart.UseVisualStyleBackColor = False
@@ -267,19 +267,19 @@ Partial Class QmngrMain
         Me.grpBase.Controls.Add(Me.lblTotalShirts)
         Me.grpBase.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.grpBase.ForeColor = System.Drawing.SystemColors.ControlText
-        Me.grpBase.Location = New System.Drawing.Point(7, SHIRT_STATUS_WHITE_START)
+        Me.grpBase.Location = New System.Drawing.Point(7, 10)
         Me.grpBase.Name = "grpBase"
         Me.grpBase.Size = New System.Drawing.Size(550, 239)
-        Me.grpBase.TabIndex = NAK
+        Me.grpBase.TabIndex = 15
         Me.grpBase.TabStop = False
         Me.grpBase.Text = "Mod Base"
         '
         'cboMaintenence
         '
         Me.cboMaintenence.FormattingEnabled = True
-        Me.cboMaintenence.Location = New System.Drawing.Point(440, CMD_SET_TOTAL_PRINTS)
+        Me.cboMaintenence.Location = New System.Drawing.Point(440, 141)
         Me.cboMaintenence.Name = "cboMaintenence"
-        Me.cboMaintenence.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cboMaintenence.Size = New System.Drawing.Size(95, 21)
         Me.cboMaintenence.TabIndex = 26
         Me.tipHelp.SetToolTip(Me.cboMaintenence, "Choose one")
         '
@@ -287,54 +287,54 @@ Partial Class QmngrMain
         '
         Me.cmdTestAHD.Location = New System.Drawing.Point(300, 170)
         Me.cmdTestAHD.Name = "cmdTestAHD"
-        Me.cmdTestAHD.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cmdTestAHD.Size = New System.Drawing.Size(95, 21)
         Me.cmdTestAHD.TabIndex = 25
         Me.cmdTestAHD.Text = "Test AHD"
         Me.cmdTestAHD.UseVisualStyleBackColor = True
         '
         'lblTotalLayers
         '
-        Me.lblTotalLayers.Location = New System.Drawing.Point(SHIRT_STATUS_WHITE_START, 145)
+        Me.lblTotalLayers.Location = New System.Drawing.Point(10, 145)
         Me.lblTotalLayers.Name = "lblTotalLayers"
-        Me.lblTotalLayers.Size = New System.Drawing.Size(CMD_GET_PRINT_POSITION, STATUS_Y_MOVING)
+        Me.lblTotalLayers.Size = New System.Drawing.Size(150, 21)
         Me.lblTotalLayers.TabIndex = 24
         Me.lblTotalLayers.Text = "Total Layers :"
         Me.lblTotalLayers.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'cmdNozzleCheck
         '
-        Me.cmdNozzleCheck.Location = New System.Drawing.Point(440, CMD_MOVE_HEAD_BACK_HOME)
+        Me.cmdNozzleCheck.Location = New System.Drawing.Point(440, 81)
         Me.cmdNozzleCheck.Name = "cmdNozzleCheck"
-        Me.cmdNozzleCheck.Size = New System.Drawing.Size(95, STATUS_Y_MOVING)
+        Me.cmdNozzleCheck.Size = New System.Drawing.Size(95, 21)
         Me.cmdNozzleCheck.TabIndex = 22
         Me.cmdNozzleCheck.Text = "Nozzle Check"
         Me.cmdNozzleCheck.UseVisualStyleBackColor = True
         '
         'prgPassTime
         '
-        Me.prgPassTime.Location = New System.Drawing.Point(170, STATUS_ERROR_EPSON_CHIP_RESET_FAIL)
+        Me.prgPassTime.Location = New System.Drawing.Point(170, 200)
         Me.prgPassTime.Name = "prgPassTime"
-        Me.prgPassTime.Size = New System.Drawing.Size(365, STATUS_Y_MOVING)
+        Me.prgPassTime.Size = New System.Drawing.Size(365, 21)
         Me.prgPassTime.Step = 1
-        Me.prgPassTime.TabIndex = STATUS_Y_MOVING
+        Me.prgPassTime.TabIndex = 21
         Me.prgPassTime.Visible = False
         '
         'numPassTime
         '
-        Me.numPassTime.Location = New System.Drawing.Point(112, STATUS_ERROR_EPSON_CHIP_RESET_FAIL)
+        Me.numPassTime.Location = New System.Drawing.Point(112, 200)
         Me.numPassTime.Maximum = New Decimal(New Integer() {255, 0, 0, 0})
         Me.numPassTime.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.numPassTime.Name = "numPassTime"
-        Me.numPassTime.Size = New System.Drawing.Size(42, STATUS_AHD_FAULT)
-        Me.numPassTime.TabIndex = STATUS_AHD_FAULT
+        Me.numPassTime.Size = New System.Drawing.Size(42, 20)
+        Me.numPassTime.TabIndex = 20
         Me.numPassTime.Value = New Decimal(New Integer() {1, 0, 0, 0})
         Me.numPassTime.Visible = False
         '
         'lblPassTime
         '
-        Me.lblPassTime.Location = New System.Drawing.Point(SHIRT_STATUS_WHITE_START, STATUS_ERROR_EPSON_CHIP_RESET_FAIL)
+        Me.lblPassTime.Location = New System.Drawing.Point(10, 200)
         Me.lblPassTime.Name = "lblPassTime"
-        Me.lblPassTime.Size = New System.Drawing.Size(96, STATUS_Y_MOVING)
+        Me.lblPassTime.Size = New System.Drawing.Size(96, 21)
         Me.lblPassTime.TabIndex = 19
         Me.lblPassTime.Text = "2nd Pass Time :"
         Me.lblPassTime.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -342,9 +342,9 @@ Partial Class QmngrMain
         '
         'cmdYmove
         '
-        Me.cmdYmove.Location = New System.Drawing.Point(488, CMD_AHD_MODE_NORMAL)
+        Me.cmdYmove.Location = New System.Drawing.Point(488, 54)
         Me.cmdYmove.Name = "cmdYmove"
-        Me.cmdYmove.Size = New System.Drawing.Size(CMD_AHD_AUTOLEVEL, STATUS_Y_MOVING)
+        Me.cmdYmove.Size = New System.Drawing.Size(60, 21)
         Me.cmdYmove.TabIndex = 17
         Me.cmdYmove.Text = "Move Y"
         Me.cmdYmove.UseVisualStyleBackColor = True
@@ -352,10 +352,10 @@ Partial Class QmngrMain
         '
         'numYposition
         '
-        Me.numYposition.Location = New System.Drawing.Point(427, CMD_AHD_MODE_NORMAL)
+        Me.numYposition.Location = New System.Drawing.Point(427, 54)
         Me.numYposition.Maximum = New Decimal(New Integer() {60000, 0, 0, 0})
         Me.numYposition.Name = "numYposition"
-        Me.numYposition.Size = New System.Drawing.Size(CMD_AHD_AUTOLEVEL, STATUS_AHD_FAULT)
+        Me.numYposition.Size = New System.Drawing.Size(60, 20)
         Me.numYposition.TabIndex = 18
         Me.numYposition.Visible = False
         '
@@ -396,10 +396,10 @@ Partial Class QmngrMain
         'lblOnline
         '
         Me.lblOnline.BackColor = System.Drawing.SystemColors.ControlDarkDark
-        Me.lblOnline.Location = New System.Drawing.Point(330, CMD_GET_TOTAL_PRINTS_OLD)
+        Me.lblOnline.Location = New System.Drawing.Point(330, 37)
         Me.lblOnline.Name = "lblOnline"
         Me.lblOnline.Size = New System.Drawing.Size(59, 17)
-        Me.lblOnline.TabIndex = STATUS_Y_MOVING
+        Me.lblOnline.TabIndex = 21
         Me.lblOnline.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'cmdRead
@@ -407,7 +407,7 @@ Partial Class QmngrMain
         Me.cmdRead.Location = New System.Drawing.Point(490, 322)
         Me.cmdRead.Name = "cmdRead"
         Me.cmdRead.Size = New System.Drawing.Size(45, 33)
-        Me.cmdRead.TabIndex = STATUS_AHD_FAULT
+        Me.cmdRead.TabIndex = 20
         Me.cmdRead.Text = "read"
         Me.cmdRead.UseVisualStyleBackColor = True
         Me.cmdRead.Visible = False
@@ -426,7 +426,7 @@ Partial Class QmngrMain
         '
         Me.lblData.Location = New System.Drawing.Point(330, 378)
         Me.lblData.Name = "lblData"
-        Me.lblData.Size = New System.Drawing.Size(STATUS_ERROR_PLATEN_OBSTRUCTION, NAK)
+        Me.lblData.Size = New System.Drawing.Size(210, 15)
         Me.lblData.TabIndex = 18
         '
         'lblDebug
@@ -434,7 +434,7 @@ Partial Class QmngrMain
         Me.lblDebug.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.lblDebug.Location = New System.Drawing.Point(332, 58)
         Me.lblDebug.Name = "lblDebug"
-        Me.lblDebug.Size = New System.Drawing.Size(STATUS_ERROR_EPSON_SCRIPT_3, NAK)
+        Me.lblDebug.Size = New System.Drawing.Size(203, 15)
         Me.lblDebug.TabIndex = 17
         Me.lblDebug.Visible = False
         '
@@ -442,7 +442,7 @@ Partial Class QmngrMain
         '
         Me.cmdReprinter.Location = New System.Drawing.Point(455, 22)
         Me.cmdReprinter.Name = "cmdReprinter"
-        Me.cmdReprinter.Size = New System.Drawing.Size(CMD_MOVE_HEAD_OUT, 26)
+        Me.cmdReprinter.Size = New System.Drawing.Size(80, 26)
         Me.cmdReprinter.TabIndex = 16
         Me.cmdReprinter.Text = "Reprinter"
         Me.cmdReprinter.UseVisualStyleBackColor = True
@@ -452,27 +452,27 @@ Partial Class QmngrMain
         Me.cmdReset.Location = New System.Drawing.Point(343, 350)
         Me.cmdReset.Name = "cmdReset"
         Me.cmdReset.Size = New System.Drawing.Size(134, 26)
-        Me.cmdReset.TabIndex = NAK
+        Me.cmdReset.TabIndex = 15
         Me.cmdReset.Text = "Refresh and clear counts"
         Me.cmdReset.UseVisualStyleBackColor = True
         '
         'cmdDeleteTitle
         '
         Me.cmdDeleteTitle.Font = New System.Drawing.Font("MS Reference Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.cmdDeleteTitle.Location = New System.Drawing.Point(343, TIMER_COMM_RELOAD)
+        Me.cmdDeleteTitle.Location = New System.Drawing.Point(343, 250)
         Me.cmdDeleteTitle.Name = "cmdDeleteTitle"
         Me.cmdDeleteTitle.Size = New System.Drawing.Size(134, 26)
-        Me.cmdDeleteTitle.TabIndex = SHIRT_STATUS_WHITE_ABORTING
+        Me.cmdDeleteTitle.TabIndex = 14
         Me.cmdDeleteTitle.Text = "Delete Selected Title"
         Me.cmdDeleteTitle.UseVisualStyleBackColor = True
         '
         'chk2pass
         '
         Me.chk2pass.AutoSize = True
-        Me.chk2pass.Location = New System.Drawing.Point(343, STATUS_ERROR_EPSON_CHIP_RESET_FAIL)
+        Me.chk2pass.Location = New System.Drawing.Point(343, 200)
         Me.chk2pass.Name = "chk2pass"
         Me.chk2pass.Size = New System.Drawing.Size(131, 17)
-        Me.chk2pass.TabIndex = SHIRT_STATUS_WHITE_DONE
+        Me.chk2pass.TabIndex = 13
         Me.chk2pass.Text = "2 passes of color layer"
         Me.chk2pass.UseVisualStyleBackColor = True
         '
@@ -480,8 +480,8 @@ Partial Class QmngrMain
         '
         Me.lblNext.Location = New System.Drawing.Point(513, 82)
         Me.lblNext.Name = "lblNext"
-        Me.lblNext.Size = New System.Drawing.Size(32, STATUS_Y_MOVING)
-        Me.lblNext.TabIndex = SHIRT_STATUS_WHITE_FINISHING
+        Me.lblNext.Size = New System.Drawing.Size(32, 21)
+        Me.lblNext.TabIndex = 12
         Me.lblNext.Text = "Next"
         Me.lblNext.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
@@ -491,17 +491,17 @@ Partial Class QmngrMain
         Me.cmdCancelAll.Location = New System.Drawing.Point(343, 300)
         Me.cmdCancelAll.Name = "cmdCancelAll"
         Me.cmdCancelAll.Size = New System.Drawing.Size(134, 26)
-        Me.cmdCancelAll.TabIndex = SHIRT_STATUS_WHITE_PRINTING
+        Me.cmdCancelAll.TabIndex = 11
         Me.cmdCancelAll.Text = "Delete ALL Titles"
         Me.cmdCancelAll.UseVisualStyleBackColor = True
         '
         'lblCopies
         '
         Me.lblCopies.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblCopies.Location = New System.Drawing.Point(SHIRT_STATUS_WHITE_DONE, TIMER_COMM_RELOAD)
+        Me.lblCopies.Location = New System.Drawing.Point(13, 250)
         Me.lblCopies.Name = "lblCopies"
         Me.lblCopies.Size = New System.Drawing.Size(72, 31)
-        Me.lblCopies.TabIndex = SHIRT_STATUS_WHITE_START
+        Me.lblCopies.TabIndex = 10
         Me.lblCopies.Text = "Copies :"
         Me.lblCopies.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -509,7 +509,7 @@ Partial Class QmngrMain
         '
         Me.lblCount.Location = New System.Drawing.Point(321, 73)
         Me.lblCount.Name = "lblCount"
-        Me.lblCount.Size = New System.Drawing.Size(CMD_AHD_AUTOLEVEL, 30)
+        Me.lblCount.Size = New System.Drawing.Size(60, 30)
         Me.lblCount.TabIndex = 9
         Me.lblCount.Text = "Count Remaining"
         Me.lblCount.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -517,16 +517,16 @@ Partial Class QmngrMain
         'numCopies
         '
         Me.numCopies.Font = New System.Drawing.Font("Microsoft Sans Serif", 15.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.numCopies.Location = New System.Drawing.Point(STATUS_Y_MOVING, 285)
+        Me.numCopies.Location = New System.Drawing.Point(21, 285)
         Me.numCopies.Name = "numCopies"
-        Me.numCopies.Size = New System.Drawing.Size(CMD_AHD_MODE_WIDE, 31)
+        Me.numCopies.Size = New System.Drawing.Size(57, 31)
         Me.numCopies.TabIndex = 8
         '
         'lstJobs
         '
         Me.lstJobs.Font = New System.Drawing.Font("Lucida Console", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lstJobs.FormattingEnabled = True
-        Me.lstJobs.ItemHeight = SHIRT_STATUS_WHITE_FINISHING
+        Me.lstJobs.ItemHeight = 12
         Me.lstJobs.Location = New System.Drawing.Point(91, 197)
         Me.lstJobs.Name = "lstJobs"
         Me.lstJobs.Size = New System.Drawing.Size(230, 196)
@@ -534,9 +534,9 @@ Partial Class QmngrMain
         '
         'lblNumJobs
         '
-        Me.lblNumJobs.Location = New System.Drawing.Point(CMD_AHD_MODE_NORMAL, 82)
+        Me.lblNumJobs.Location = New System.Drawing.Point(54, 82)
         Me.lblNumJobs.Name = "lblNumJobs"
-        Me.lblNumJobs.Size = New System.Drawing.Size(34, STATUS_Y_MOVING)
+        Me.lblNumJobs.Size = New System.Drawing.Size(34, 21)
         Me.lblNumJobs.TabIndex = 6
         Me.lblNumJobs.Text = "Jobs"
         Me.lblNumJobs.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -544,34 +544,34 @@ Partial Class QmngrMain
         'cboQueue2
         '
         Me.cboQueue2.FormattingEnabled = True
-        Me.cboQueue2.Location = New System.Drawing.Point(CMD_TURN_PRINTER2_BACK_ON, 58)
+        Me.cboQueue2.Location = New System.Drawing.Point(90, 58)
         Me.cboQueue2.Name = "cboQueue2"
-        Me.cboQueue2.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.cboQueue2.Size = New System.Drawing.Size(230, 21)
         Me.cboQueue2.TabIndex = 1
         Me.cboQueue2.Visible = False
         '
         'cboQueue1
         '
         Me.cboQueue1.FormattingEnabled = True
-        Me.cboQueue1.Location = New System.Drawing.Point(CMD_TURN_PRINTER2_BACK_ON, 34)
+        Me.cboQueue1.Location = New System.Drawing.Point(90, 34)
         Me.cboQueue1.Name = "cboQueue1"
-        Me.cboQueue1.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.cboQueue1.Size = New System.Drawing.Size(230, 21)
         Me.cboQueue1.TabIndex = 0
         '
         'lblJob
         '
         Me.lblJob.Location = New System.Drawing.Point(91, 82)
         Me.lblJob.Name = "lblJob"
-        Me.lblJob.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.lblJob.Size = New System.Drawing.Size(230, 21)
         Me.lblJob.TabIndex = 5
         Me.lblJob.Text = "Current Job"
         Me.lblJob.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lblQueue
         '
-        Me.lblQueue.Location = New System.Drawing.Point(CMD_TURN_PRINTER2_BACK_ON, SHIRT_STATUS_WHITE_START)
+        Me.lblQueue.Location = New System.Drawing.Point(90, 10)
         Me.lblQueue.Name = "lblQueue"
-        Me.lblQueue.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.lblQueue.Size = New System.Drawing.Size(230, 21)
         Me.lblQueue.TabIndex = 4
         Me.lblQueue.Text = "Queue"
         Me.lblQueue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -589,7 +589,7 @@ Partial Class QmngrMain
         Me.panColor.Controls.Add(Me.lblNumJobsQ2)
         Me.panColor.Controls.Add(Me.lblJobStatus2)
         Me.panColor.Controls.Add(Me.cboJobInQ2)
-        Me.panColor.Location = New System.Drawing.Point(2, CMD_MOVE_Y)
+        Me.panColor.Location = New System.Drawing.Point(2, 152)
         Me.panColor.Name = "panColor"
         Me.panColor.Size = New System.Drawing.Size(546, 44)
         Me.panColor.TabIndex = 3
@@ -601,9 +601,9 @@ Partial Class QmngrMain
         Me.optNextColor.FlatAppearance.CheckedBackColor = System.Drawing.Color.Lime
         Me.optNextColor.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.optNextColor.ForeColor = System.Drawing.SystemColors.ControlLightLight
-        Me.optNextColor.Location = New System.Drawing.Point(520, NAK)
+        Me.optNextColor.Location = New System.Drawing.Point(520, 15)
         Me.optNextColor.Name = "optNextColor"
-        Me.optNextColor.Size = New System.Drawing.Size(SHIRT_STATUS_WHITE_ABORTING, SHIRT_STATUS_WHITE_ABORTING)
+        Me.optNextColor.Size = New System.Drawing.Size(14, 14)
         Me.optNextColor.TabIndex = 18
         Me.optNextColor.TabStop = True
         Me.optNextColor.UseVisualStyleBackColor = False
@@ -611,9 +611,9 @@ Partial Class QmngrMain
         'lblColor
         '
         Me.lblColor.ForeColor = System.Drawing.Color.White
-        Me.lblColor.Location = New System.Drawing.Point(6, SHIRT_STATUS_WHITE_START)
+        Me.lblColor.Location = New System.Drawing.Point(6, 10)
         Me.lblColor.Name = "lblColor"
-        Me.lblColor.Size = New System.Drawing.Size(42, STATUS_Y_MOVING)
+        Me.lblColor.Size = New System.Drawing.Size(42, 21)
         Me.lblColor.TabIndex = 9
         Me.lblColor.Text = "Color -"
         Me.lblColor.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -622,9 +622,9 @@ Partial Class QmngrMain
         '
         Me.cmdNextClr.Font = New System.Drawing.Font("Wingdings 3", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(2, Byte))
         Me.cmdNextClr.Image = CType(resources.GetObject("cmdNextClr.Image"), System.Drawing.Image)
-        Me.cmdNextClr.Location = New System.Drawing.Point(421, SHIRT_STATUS_WHITE_START)
+        Me.cmdNextClr.Location = New System.Drawing.Point(421, 10)
         Me.cmdNextClr.Name = "cmdNextClr"
-        Me.cmdNextClr.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdNextClr.Size = New System.Drawing.Size(21, 21)
         Me.cmdNextClr.TabIndex = 8
         Me.tipHelp.SetToolTip(Me.cmdNextClr, "Release when platen is in position")
         Me.cmdNextClr.UseVisualStyleBackColor = True
@@ -633,9 +633,9 @@ Partial Class QmngrMain
         '
         Me.cmdRemoveClr.Enabled = False
         Me.cmdRemoveClr.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.cmdRemoveClr.Location = New System.Drawing.Point(375, SHIRT_STATUS_WHITE_START)
+        Me.cmdRemoveClr.Location = New System.Drawing.Point(375, 10)
         Me.cmdRemoveClr.Name = "cmdRemoveClr"
-        Me.cmdRemoveClr.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdRemoveClr.Size = New System.Drawing.Size(21, 21)
         Me.cmdRemoveClr.TabIndex = 7
         Me.cmdRemoveClr.Text = "X"
         Me.tipHelp.SetToolTip(Me.cmdRemoveClr, "Remove layer from queue")
@@ -645,9 +645,9 @@ Partial Class QmngrMain
         'cmdStopClr
         '
         Me.cmdStopClr.Font = New System.Drawing.Font("Wingdings", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(2, Byte))
-        Me.cmdStopClr.Location = New System.Drawing.Point(398, SHIRT_STATUS_WHITE_START)
+        Me.cmdStopClr.Location = New System.Drawing.Point(398, 10)
         Me.cmdStopClr.Name = "cmdStopClr"
-        Me.cmdStopClr.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdStopClr.Size = New System.Drawing.Size(21, 21)
         Me.cmdStopClr.TabIndex = 6
         Me.cmdStopClr.Text = "n"
         Me.tipHelp.SetToolTip(Me.cmdStopClr, "Don't allow layer to release")
@@ -655,9 +655,9 @@ Partial Class QmngrMain
         '
         'numColorCnt
         '
-        Me.numColorCnt.Location = New System.Drawing.Point(330, SHIRT_STATUS_WHITE_START)
+        Me.numColorCnt.Location = New System.Drawing.Point(330, 10)
         Me.numColorCnt.Name = "numColorCnt"
-        Me.numColorCnt.Size = New System.Drawing.Size(40, STATUS_AHD_FAULT)
+        Me.numColorCnt.Size = New System.Drawing.Size(40, 20)
         Me.numColorCnt.TabIndex = 5
         '
         'lblNumJobsQ2
@@ -665,18 +665,18 @@ Partial Class QmngrMain
         Me.lblNumJobsQ2.BackColor = System.Drawing.Color.Transparent
         Me.lblNumJobsQ2.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblNumJobsQ2.ForeColor = System.Drawing.Color.White
-        Me.lblNumJobsQ2.Location = New System.Drawing.Point(CMD_GET_CURRENT_AHD_MODE, SHIRT_STATUS_WHITE_START)
+        Me.lblNumJobsQ2.Location = New System.Drawing.Point(53, 10)
         Me.lblNumJobsQ2.Name = "lblNumJobsQ2"
-        Me.lblNumJobsQ2.Size = New System.Drawing.Size(34, STATUS_Y_MOVING)
+        Me.lblNumJobsQ2.Size = New System.Drawing.Size(34, 21)
         Me.lblNumJobsQ2.TabIndex = 4
         Me.lblNumJobsQ2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lblJobStatus2
         '
         Me.lblJobStatus2.BackColor = System.Drawing.Color.Yellow
-        Me.lblJobStatus2.Location = New System.Drawing.Point(450, SHIRT_STATUS_WHITE_START)
+        Me.lblJobStatus2.Location = New System.Drawing.Point(450, 10)
         Me.lblJobStatus2.Name = "lblJobStatus2"
-        Me.lblJobStatus2.Size = New System.Drawing.Size(CMD_AHD_AUTOLEVEL, STATUS_Y_MOVING)
+        Me.lblJobStatus2.Size = New System.Drawing.Size(60, 21)
         Me.lblJobStatus2.TabIndex = 3
         Me.lblJobStatus2.Text = "Paused"
         Me.lblJobStatus2.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -684,9 +684,9 @@ Partial Class QmngrMain
         'cboJobInQ2
         '
         Me.cboJobInQ2.FormattingEnabled = True
-        Me.cboJobInQ2.Location = New System.Drawing.Point(CMD_TURN_PRINTER2_BACK_ON, SHIRT_STATUS_WHITE_START)
+        Me.cboJobInQ2.Location = New System.Drawing.Point(90, 10)
         Me.cboJobInQ2.Name = "cboJobInQ2"
-        Me.cboJobInQ2.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.cboJobInQ2.Size = New System.Drawing.Size(230, 21)
         Me.cboJobInQ2.TabIndex = 2
         '
         'panWhite
@@ -701,7 +701,7 @@ Partial Class QmngrMain
         Me.panWhite.Controls.Add(Me.lblNumJobsQ1)
         Me.panWhite.Controls.Add(Me.lblJobStatus1)
         Me.panWhite.Controls.Add(Me.cboJobInQ1)
-        Me.panWhite.Location = New System.Drawing.Point(2, STATUS_PRINT_ABORT)
+        Me.panWhite.Location = New System.Drawing.Point(2, 107)
         Me.panWhite.Name = "panWhite"
         Me.panWhite.Size = New System.Drawing.Size(546, 44)
         Me.panWhite.TabIndex = 2
@@ -711,18 +711,18 @@ Partial Class QmngrMain
         Me.optNextWhite.Appearance = System.Windows.Forms.Appearance.Button
         Me.optNextWhite.FlatAppearance.CheckedBackColor = System.Drawing.Color.Lime
         Me.optNextWhite.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.optNextWhite.Location = New System.Drawing.Point(520, NAK)
+        Me.optNextWhite.Location = New System.Drawing.Point(520, 15)
         Me.optNextWhite.Name = "optNextWhite"
-        Me.optNextWhite.Size = New System.Drawing.Size(SHIRT_STATUS_WHITE_ABORTING, SHIRT_STATUS_WHITE_ABORTING)
+        Me.optNextWhite.Size = New System.Drawing.Size(14, 14)
         Me.optNextWhite.TabIndex = 17
         Me.optNextWhite.TabStop = True
         Me.optNextWhite.UseVisualStyleBackColor = True
         '
         'lblWhite
         '
-        Me.lblWhite.Location = New System.Drawing.Point(6, SHIRT_STATUS_WHITE_START)
+        Me.lblWhite.Location = New System.Drawing.Point(6, 10)
         Me.lblWhite.Name = "lblWhite"
-        Me.lblWhite.Size = New System.Drawing.Size(42, STATUS_Y_MOVING)
+        Me.lblWhite.Size = New System.Drawing.Size(42, 21)
         Me.lblWhite.TabIndex = 8
         Me.lblWhite.Text = "White -"
         Me.lblWhite.TextAlign = System.Drawing.ContentAlignment.MiddleRight
@@ -731,9 +731,9 @@ Partial Class QmngrMain
         '
         Me.cmdRemoveWht.Enabled = False
         Me.cmdRemoveWht.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.cmdRemoveWht.Location = New System.Drawing.Point(375, SHIRT_STATUS_WHITE_START)
+        Me.cmdRemoveWht.Location = New System.Drawing.Point(375, 10)
         Me.cmdRemoveWht.Name = "cmdRemoveWht"
-        Me.cmdRemoveWht.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdRemoveWht.Size = New System.Drawing.Size(21, 21)
         Me.cmdRemoveWht.TabIndex = 7
         Me.cmdRemoveWht.Text = "X"
         Me.tipHelp.SetToolTip(Me.cmdRemoveWht, "Remove layer from queue")
@@ -743,9 +743,9 @@ Partial Class QmngrMain
         'cmdNextWht
         '
         Me.cmdNextWht.Image = CType(resources.GetObject("cmdNextWht.Image"), System.Drawing.Image)
-        Me.cmdNextWht.Location = New System.Drawing.Point(421, SHIRT_STATUS_WHITE_START)
+        Me.cmdNextWht.Location = New System.Drawing.Point(421, 10)
         Me.cmdNextWht.Name = "cmdNextWht"
-        Me.cmdNextWht.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdNextWht.Size = New System.Drawing.Size(21, 21)
         Me.cmdNextWht.TabIndex = 6
         Me.tipHelp.SetToolTip(Me.cmdNextWht, "Release when platen is in position")
         Me.cmdNextWht.UseVisualStyleBackColor = True
@@ -753,9 +753,9 @@ Partial Class QmngrMain
         'cmdStopWht
         '
         Me.cmdStopWht.Font = New System.Drawing.Font("Wingdings", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(2, Byte))
-        Me.cmdStopWht.Location = New System.Drawing.Point(398, SHIRT_STATUS_WHITE_START)
+        Me.cmdStopWht.Location = New System.Drawing.Point(398, 10)
         Me.cmdStopWht.Name = "cmdStopWht"
-        Me.cmdStopWht.Size = New System.Drawing.Size(STATUS_Y_MOVING, STATUS_Y_MOVING)
+        Me.cmdStopWht.Size = New System.Drawing.Size(21, 21)
         Me.cmdStopWht.TabIndex = 5
         Me.cmdStopWht.Text = "n"
         Me.tipHelp.SetToolTip(Me.cmdStopWht, "Don't allow layer to release")
@@ -763,26 +763,26 @@ Partial Class QmngrMain
         '
         'numWhiteCnt
         '
-        Me.numWhiteCnt.Location = New System.Drawing.Point(330, SHIRT_STATUS_WHITE_START)
+        Me.numWhiteCnt.Location = New System.Drawing.Point(330, 10)
         Me.numWhiteCnt.Name = "numWhiteCnt"
-        Me.numWhiteCnt.Size = New System.Drawing.Size(40, STATUS_AHD_FAULT)
+        Me.numWhiteCnt.Size = New System.Drawing.Size(40, 20)
         Me.numWhiteCnt.TabIndex = 4
         '
         'lblNumJobsQ1
         '
         Me.lblNumJobsQ1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblNumJobsQ1.Location = New System.Drawing.Point(CMD_GET_CURRENT_AHD_MODE, SHIRT_STATUS_WHITE_START)
+        Me.lblNumJobsQ1.Location = New System.Drawing.Point(53, 10)
         Me.lblNumJobsQ1.Name = "lblNumJobsQ1"
-        Me.lblNumJobsQ1.Size = New System.Drawing.Size(34, STATUS_Y_MOVING)
+        Me.lblNumJobsQ1.Size = New System.Drawing.Size(34, 21)
         Me.lblNumJobsQ1.TabIndex = 3
         Me.lblNumJobsQ1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lblJobStatus1
         '
         Me.lblJobStatus1.BackColor = System.Drawing.Color.Yellow
-        Me.lblJobStatus1.Location = New System.Drawing.Point(450, SHIRT_STATUS_WHITE_START)
+        Me.lblJobStatus1.Location = New System.Drawing.Point(450, 10)
         Me.lblJobStatus1.Name = "lblJobStatus1"
-        Me.lblJobStatus1.Size = New System.Drawing.Size(CMD_AHD_AUTOLEVEL, STATUS_Y_MOVING)
+        Me.lblJobStatus1.Size = New System.Drawing.Size(60, 21)
         Me.lblJobStatus1.TabIndex = 2
         Me.lblJobStatus1.Text = "Paused"
         Me.lblJobStatus1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -790,9 +790,9 @@ Partial Class QmngrMain
         'cboJobInQ1
         '
         Me.cboJobInQ1.FormattingEnabled = True
-        Me.cboJobInQ1.Location = New System.Drawing.Point(CMD_TURN_PRINTER2_BACK_ON, SHIRT_STATUS_WHITE_START)
+        Me.cboJobInQ1.Location = New System.Drawing.Point(90, 10)
         Me.cboJobInQ1.Name = "cboJobInQ1"
-        Me.cboJobInQ1.Size = New System.Drawing.Size(230, STATUS_Y_MOVING)
+        Me.cboJobInQ1.Size = New System.Drawing.Size(230, 21)
         Me.cboJobInQ1.TabIndex = 1
         '
         'tmrAHDgap
@@ -805,11 +805,11 @@ Partial Class QmngrMain
         '
         'tmrQueue
         '
-        Me.tmrQueue.Interval = STATUS_PING_RESPONSE
+        Me.tmrQueue.Interval = 1000
         '
         'tmrPass
         '
-        Me.tmrPass.Interval = STATUS_PING_RESPONSE
+        Me.tmrPass.Interval = 1000
         '
         'tmrSpool
         '
