@@ -115,9 +115,7 @@ Partial Public Class QmngrMain
         ' With the port closed nothing is sent. The auto-level and test AHD buttons rely on this
         ' check.
         If bPortOpen Then
-            ' STATUS_AHD_FAULT (20) is used here only as the reload value for the port-check
-            ' counter.
-            nCntCheckPort = STATUS_AHD_FAULT
+            nCntCheckPort = 20
             If responseExpected Then
                 ' &HFF marks that a reply to this byte is still pending.
                 nStatusMessage = &HFF
@@ -130,7 +128,7 @@ Partial Public Class QmngrMain
     Private Sub SendMessage(ByVal numBytesToSend As Byte)
         Dim nCalcChkSum As Integer = 0
 
-        nCntCheckPort = STATUS_AHD_FAULT
+        nCntCheckPort = 20
         SerialPortBase.Write(TXbuffer, 0, 1)            '(here byte 0 = number of bytes)
         Thread.Sleep(1)
         For n = 1 To numBytesToSend
@@ -253,9 +251,8 @@ Partial Public Class QmngrMain
                     bCmdGetAutoCleanTime = True         'because startup will read this
                     My.Computer.FileSystem.WriteAllText(LogFileName, "User forced sleep mode." & vbCrLf, True)
                 Else
-                    ' Index 14 is the "Never" entry. Its number only happens to match
-                    ' SHIRT_STATUS_WHITE_ABORTING.
-                    If cboAutoClean.SelectedIndex = SHIRT_STATUS_WHITE_ABORTING Then 'Never (=shirt status 14)
+                    ' Index 14 is the "NEVER" entry.
+                    If cboAutoClean.SelectedIndex = 14 Then 'Never
                         SerialPortBase.ReceivedBytesThreshold = 1
                         SendByte(CMD_AUTO_CLEAN_TIME_NEVER, False)
                         My.Computer.FileSystem.WriteAllText(LogFileName, "User changed auto-clean to : NEVER" & vbCrLf, True)
@@ -369,7 +366,7 @@ Partial Public Class QmngrMain
         ActivePrintQue2 = Queues(cboQueue1.SelectedIndex)
         lblNumJobsQ2.Text = ActivePrintQue1.NumberOfJobs
         ' 1000 ms, so job counts are polled once a second.
-        tmrQueue.Interval = STATUS_PING_RESPONSE    'slow down checks for job changes
+        tmrQueue.Interval = 1000    'slow down checks for job changes
 
         tmrQueue.Enabled = True
 
@@ -480,7 +477,7 @@ Partial Public Class QmngrMain
             ' end on ActiveQue1index.
             cboQueue2.SelectedIndex = ActiveQue2index
             cboQueue1.SelectedIndex = ActiveQue1index
-            tmrQueue.Interval = STATUS_PING_RESPONSE    'slow down checks for job changes
+            tmrQueue.Interval = 1000    'slow down checks for job changes
 
             tmrQueue.Enabled = True
         End If

@@ -295,7 +295,7 @@ Partial Public Class QmngrMain
             MsgBox("Nothing to Remove.", vbOKOnly, "Print Queue Empty")
         Else
             ScriptCommand = COMMAND_PAUSE
-            ScriptTimeout = SHIRT_STATUS_WHITE_START
+            ScriptTimeout = 10
             tmrScript.Enabled = True
         End If
     End Sub
@@ -647,7 +647,7 @@ Partial Public Class QmngrMain
                 If JobPrinting.JobStatus And PrintJobStatus.Printing Then
                     JobPrinting.Pause()
                     ScriptCommand = COMMAND_CANCEL
-                    ScriptTimeout = SHIRT_STATUS_WHITE_START
+                    ScriptTimeout = 10
                     lblDebug.Text = lblDebug.Text + "p"
                 Else
                     ScriptTimeout -= 1
@@ -660,8 +660,7 @@ Partial Public Class QmngrMain
                 If JobPrinting.JobStatus And PrintJobStatus.Paused Then
                     JobPrinting.Cancel()
                     ScriptCommand = COMMAND_RESUME
-                    ' The wait for Completed after the cancel is limited to 45 ticks, not
-                    ' SHIRT_STATUS_WHITE_START.
+                    ' The wait for Completed after the cancel is limited to 45 ticks, not 10.
                     ScriptTimeout = 45
                     lblDebug.Text = lblDebug.Text + "c"
                 Else
@@ -674,7 +673,7 @@ Partial Public Class QmngrMain
             Case COMMAND_RESUME
                 If JobPrinting.JobStatus And PrintJobStatus.Completed Then
                     JobPrinting.Resume()
-                    ScriptTimeout = SHIRT_STATUS_WHITE_START
+                    ScriptTimeout = 10
                     ScriptCommand = COMMAND_PARK_HEAD
                     lblDebug.Text = lblDebug.Text + "u"
                 Else

@@ -172,10 +172,9 @@ Partial Public Class QmngrMain
                             If nCntCheckPort > 0 Then
                                 nCntCheckPort = nCntCheckPort - 1
                                 If nCntCheckPort = 0 Then 'make sure that port wasn't shut down for some reason
-                                    ' The reload is the constant SHIRT_STATUS_WHITE_FINISHING used
-                                    ' as a tick count. Changing that constant also changes this
-                                    ' poll interval and the reload used after five missed replies.
-                                    nCntCheckPort = SHIRT_STATUS_WHITE_FINISHING
+                                    ' The poll reloads at 12 ticks, as it does after five missed
+                                    ' replies.
+                                    nCntCheckPort = 12
                                     If SerialPortBase.IsOpen = True Then
                                         bPortOpen = True
                                         ' nRetry rises by one per status ping and only a handled
@@ -315,7 +314,7 @@ Partial Public Class QmngrMain
                             CurrentPrinterModel = 1
                             lblBaseVer.Text = "Printer firmware version : MOD1 - " & Chr(RXbuffer(4)) & "." & Chr(RXbuffer(5)) & "." & Chr(RXbuffer(6)) & Chr(RXbuffer(7)) & "  " & Chr(RXbuffer(8)) & Chr(RXbuffer(9))
                             My.Computer.FileSystem.WriteAllText(LogFileName, lblBaseVer.Text & vbCrLf, True)
-                        ElseIf RXbuffer(3) = CMD_SHORT_WAIT_FOR_NEXT_LAYER Then 'response from MOD2  ------------------------------ MOD2
+                        ElseIf RXbuffer(3) = 68 Then 'response from MOD2  ------------------------------ MOD2
                             lblBaseVer.Text = "Printer firmware version : MOD2 - ERROR"
                         ElseIf RXbuffer(3) = 77 Then '77 response from MiniGun -------------------------- Mini Gun
                             lblBaseVer.Text = "Printer firmware version : MiniGun - ERROR"
@@ -532,12 +531,12 @@ Partial Public Class QmngrMain
                             TXbuffer(0) = CMD_JOB_DATA
                             TXbuffer(2) = NextRelease
                             ' Layout is [0] CMD_JOB_DATA, [1] length, [2] NextRelease, then the
-                            ' title characters, cut to STATUS_AHD_FAULT characters. Title "ABC"
+                            ' title characters, cut to 20 characters. Title "ABC"
                             ' with NextRelease 1 gives CMD_JOB_DATA, 4, 1, 65, 66, 67 and then
                             ' SendMessage(5).
                             ParseCharTotal = Len(JobTitles(nTitleSelected).ImageTitle)
-                            If ParseCharTotal > STATUS_AHD_FAULT Then
-                                ParseCharTotal = STATUS_AHD_FAULT
+                            If ParseCharTotal > 20 Then
+                                ParseCharTotal = 20
                             End If
                             For ncPos = 1 To ParseCharTotal
                                 TXbuffer(ncPos + 2) = Asc(Mid(JobTitles(nTitleSelected).ImageTitle, ncPos, 1))
@@ -939,7 +938,7 @@ Partial Public Class QmngrMain
                                             My.Computer.FileSystem.WriteAllText(LogFileName, "Printer must be off at " & Now.ToString & vbCrLf, True)
                                         End If
                                     Else
-                                        nCntCheckPort = SHIRT_STATUS_WHITE_FINISHING
+                                        nCntCheckPort = 12
                                     End If
                                 Else
                                     My.Computer.FileSystem.WriteAllText(LogFileName, "nCurrentStatus = 255" & Str(nRetry) & vbCrLf, True)

@@ -113,7 +113,7 @@ Partial Public Class QmngrMain
                 ' Names containing "Local Job" have their image name start at character 11; others
                 ' start at character 1.
                 If InStr(JobArrayQ1(ptrOffset).JobName, "Local Job") Then
-                    nImagemode = SHIRT_STATUS_WHITE_PRINTING
+                    nImagemode = 11
                 Else
                     nImagemode = 1
                 End If
