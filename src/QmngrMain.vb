@@ -182,28 +182,19 @@ Partial Public Class QmngrMain
     Private Const CMD_AHD_SET_GAP As Integer = &H3D
     Private Const CMD_AHD_GET_GAP As Integer = &H3E
     Private Const CMD_MEASURE_BEAM_SPACE As Integer = &H3F
-    ''' <summary>
-    ''' These are offsets from &amp;H3F: this one is &amp;H40, followed by &amp;H41 (CMD_NEXT_LAYER)
-    ''' through &amp;H46 (CMD_SHIRT_DONE_W_NAME). The whole chain moves as a block if &amp;H3F
-    ''' changes.
-    ''' </summary>
-    Private Const CMD_MOVE_TO_PRINT_POS_AFTER_DLY As Integer = CMD_MEASURE_BEAM_SPACE + 1
-    Private Const CMD_NEXT_LAYER As Integer = CMD_MEASURE_BEAM_SPACE + 2
+    Private Const CMD_MOVE_TO_PRINT_POS_AFTER_DLY As Integer = &H40
+    Private Const CMD_NEXT_LAYER As Integer = &H41
 
-    Private Const CMD_SHIRT_DONE As Integer = CMD_MEASURE_BEAM_SPACE + 3
-    Private Const CMD_FORCED_RAPID2ND_PASS As Integer = CMD_MEASURE_BEAM_SPACE + 4
-    Private Const CMD_SHORT_WAIT_FOR_NEXT_LAYER As Integer = CMD_MEASURE_BEAM_SPACE + 5
-    Private Const CMD_RAPID2ND_PASS_CANCELED As Integer = CMD_MEASURE_BEAM_SPACE + 6
-    Private Const CMD_SHIRT_DONE_W_NAME As Integer = CMD_MEASURE_BEAM_SPACE + 7
+    Private Const CMD_SHIRT_DONE As Integer = &H42
+    Private Const CMD_FORCED_RAPID2ND_PASS As Integer = &H43
+    Private Const CMD_SHORT_WAIT_FOR_NEXT_LAYER As Integer = &H44
+    Private Const CMD_RAPID2ND_PASS_CANCELED As Integer = &H45
+    Private Const CMD_SHIRT_DONE_W_NAME As Integer = &H46
 
-    ''' <summary>
-    ''' Counted from CMD_NEXT_LAYER &amp;H41: +15 = &amp;H50, +16 = &amp;H51, +24 = &amp;H59, +25 =
-    ''' &amp;H5A.
-    ''' </summary>
-    Private Const CMD_MOVE_HEAD_OUT As Integer = CMD_NEXT_LAYER + 15
-    Private Const CMD_MOVE_HEAD_BACK_HOME As Integer = CMD_NEXT_LAYER + 16
-    Private Const CMD_TURN_PRINTER_BACK_ON As Integer = CMD_NEXT_LAYER + 24
-    Private Const CMD_TURN_PRINTER2_BACK_ON As Integer = CMD_NEXT_LAYER + 25
+    Private Const CMD_MOVE_HEAD_OUT As Integer = &H50
+    Private Const CMD_MOVE_HEAD_BACK_HOME As Integer = &H51
+    Private Const CMD_TURN_PRINTER_BACK_ON As Integer = &H59
+    Private Const CMD_TURN_PRINTER2_BACK_ON As Integer = &H5A
 
     ' &H50 to &H80 reserved for flash memory control!
     Private Const CMD_SET_AUTO_CLEAN_TIME As Integer = &H74
@@ -270,11 +261,9 @@ Partial Public Class QmngrMain
     Friend frmConfigDialog As frmConfig
 
     ''' <summary>
-    ''' The upper bound is CMD_NEXT_LAYER - 1 = &amp;H41 - 1 = 64, so the buffer holds 65 bytes,
-    ''' indices 0 to 64. Changing CMD_MEASURE_BEAM_SPACE or CMD_NEXT_LAYER resizes this buffer as
-    ''' well.
+    ''' An upper bound of 64 gives 65 bytes, indices 0 to 64.
     ''' </summary>
-    Private RXbuffer(CMD_NEXT_LAYER - 1) As Byte         ' 64 Data bytes max allowed
+    Private RXbuffer(64) As Byte         ' 64 Data bytes max allowed
     ''' <summary>
     ''' An upper bound of 32 gives 33 bytes, indices 0 to 32.
     ''' </summary>
