@@ -19,7 +19,7 @@ Partial Public Class QmngrMain
     ''' </summary>
     Private Sub tmrComm_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrComm.Tick
         Dim ncPos, ParseCharTotal As Integer
-        Dim tempString, passedString As String
+        Dim passedString As String
 
         If bPortOpen = True Then
             If nStatusMessage = 0 Then 'nStatusMessage = 0 means that a response is waited for (means it can be interupted)
@@ -562,9 +562,8 @@ Partial Public Class QmngrMain
                                 ' A fixed raw byte sequence, sent unchanged to the nozzle-check
                                 ' queue by name. The embedded Chr(0) bytes are part of it.
                                 passedString = Chr(27) & "@" & Chr(27) & "@" & Chr(27) & "(R" & Chr(8) & Chr(0) & Chr(0) & "REMOTE1EX" & Chr(6) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(5) & Chr(1) & "NC" & Chr(2) & Chr(0) & Chr(0) & Chr(16) & "NC" & Chr(2) & Chr(0) & Chr(0) & Chr(0) & Chr(27) & Chr(0) & Chr(0) & Chr(0) & Chr(27) & Chr(0) & Chr(27) & Chr(0) & Chr(27) & Chr(0)
-                                tempString = ActivePrintQueNC.Name
-                                lblPrinterStatus.Text = "Printer Status : Sending Nozzle Check to " & tempString
-                                RawPrinter.PrintRaw(tempString, passedString)
+                                lblPrinterStatus.Text = "Printer Status : Sending Nozzle Check to " & ActivePrintQueNC.Name
+                                RawPrinter.PrintRaw(ActivePrintQueNC.Name, passedString)
                                 My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & " - Sent Nozzle Check" & vbCrLf, True)
                             Else
                                 lblPrinterStatus.Text = "Printer Status : Nozzle Check cancelled"

@@ -35,7 +35,7 @@ Partial Public Class QmngrMain
         bGetJobsExec = True
 
         Dim nImagemode As Integer
-        Dim s1a As String, s2 As String
+        Dim sJobLine As String, sTitle As String
 
         If ActivePrintQue1 Is Nothing Then
             lblPrinterStatus.Text = "Printer Status : Lost connection to Queue"
@@ -347,18 +347,18 @@ Partial Public Class QmngrMain
                             End If
 
                             ' Update the list box so the counts shown to the user reflect the data in the file
-                            s1a = lstJobs.Items(nX - 1).ToString
+                            sJobLine = lstJobs.Items(nX - 1).ToString
                             ' The list text is "1   of name", with the count in the first three
-                            ' characters. Mid(s1a, 4) keeps " of name", and the new count is
+                            ' characters. Mid(sJobLine, 4) keeps " of name", and the new count is
                             ' written over a fresh three-space field.
-                            s2 = Mid(s1a, 4)
-                            s1a = "   "
+                            sTitle = Mid(sJobLine, 4)
+                            sJobLine = "   "
                             ' The Mid statement never changes the string length, so the count
                             ' stays three characters wide. Byte values reach at most 255, which
                             ' fits. Str puts a space before a positive number, so Trim removes it;
                             ' 12 gives "12 " & " of name".
-                            Mid(s1a, 1) = Trim(Str(JobTitles(nX - 1).NumCopies))
-                            lstJobs.Items(nX - 1) = s1a & s2
+                            Mid(sJobLine, 1) = Trim(Str(JobTitles(nX - 1).NumCopies))
+                            lstJobs.Items(nX - 1) = sJobLine & sTitle
                         Next
                     End If
                 End If

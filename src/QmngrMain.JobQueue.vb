@@ -13,19 +13,17 @@ Partial Public Class QmngrMain
     ''' selected title's ShirtStatus.
     ''' </summary>
     Private Sub tmrQueue_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrQueue.Tick
-        Dim b As Boolean
+        Dim bStatusShown As Boolean
 
-
-        Dim nOrigColor As Color
-        b = False
+        bStatusShown = False
         If ActivePrintQue1 Is Nothing Then
             lblPrinterStatus.Text = "Printer Status : Lost connection to Queue"
             My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString & "tmrQueue tick but no active Q" & vbCrLf, True)
         Else
-            Dim nPrinterOnline As Boolean
+            Dim bPrinterOff As Boolean
             ' A True result means the printer is off and takes the OFFLINE branch.
-            nPrinterOnline = IsPrinterOff(ActivePrintQue1.Name)
-            If nPrinterOnline = True Then
+            bPrinterOff = IsPrinterOff(ActivePrintQue1.Name)
+            If bPrinterOff = True Then
                 ' Labels and the log change only on a transition. Since bPrinterIsOnline starts
                 ' False, the first online tick logs "Printer Online".
                 If bPrinterIsOnline = True Then
@@ -81,7 +79,7 @@ Partial Public Class QmngrMain
                         lblJobStatus1.BackColor = Color.Orange
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "None"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Printed) Then
                         If JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_WHITE_DONE Then
@@ -91,7 +89,7 @@ Partial Public Class QmngrMain
                         End If
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Printed"
-                        b = True
+                        bStatusShown = True
                     End If
                     ' The job counts as paused if either the job itself or its hosting queue is
                     ' paused.
@@ -100,25 +98,25 @@ Partial Public Class QmngrMain
                         lblJobStatus1.BackColor = Color.Gold
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Paused"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Retained) Then
                         lblJobStatus1.BackColor = Color.LimeGreen
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Retained"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Completed) Then
                         lblJobStatus1.BackColor = Color.LimeGreen
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Completed"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Restarted) Then
                         lblJobStatus1.BackColor = Color.RoyalBlue
                         lblJobStatus1.ForeColor = Color.White
                         lblJobStatus1.Text = "Restarted"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Printing) Then
                         lblJobStatus1.BackColor = Color.PaleGreen
@@ -126,31 +124,31 @@ Partial Public Class QmngrMain
                         lblJobStatus1.Text = "Printing"
                         lblPrinterStatus.Text = "Printer Status : Printing White"
                         JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_WHITE_PRINTING
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Spooling) Then
                         lblJobStatus1.BackColor = Color.PaleGreen
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Spooling"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Blocked) Then
                         lblJobStatus1.BackColor = Color.Orange
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Blocked"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Deleted) Then
                         lblJobStatus1.BackColor = Color.RoyalBlue
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Deleted"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Deleting) Then
                         lblJobStatus1.BackColor = Color.RoyalBlue
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Deleting"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Error) Then
                         lblJobStatus1.BackColor = Color.Orange
@@ -162,25 +160,25 @@ Partial Public Class QmngrMain
                         If LastQ1JobStatus <> CurrentJobInQ1.JobStatus Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, "ERROR : White Print Queue Status" & vbCrLf, True)
                         End If
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.Offline) Then
                         lblJobStatus1.BackColor = Color.Orange
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Offline"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.PaperOut) Then
                         lblJobStatus1.BackColor = Color.Orange
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "PaperOut"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ1.JobStatus And PrintJobStatus.UserIntervention) Then
                         lblJobStatus1.BackColor = Color.Orange
                         lblJobStatus1.ForeColor = Color.Black
                         lblJobStatus1.Text = "Help Me"
-                        b = True
+                        bStatusShown = True
                     End If
                     ' This matches only when no flag at all is set. Because it comes after every
                     ' flag test, it decides the label only in that case.
@@ -188,11 +186,11 @@ Partial Public Class QmngrMain
                         lblJobStatus1.BackColor = Color.Black
                         lblJobStatus1.ForeColor = Color.White
                         lblJobStatus1.Text = "No Queue"
-                        b = True
+                        bStatusShown = True
                     End If
                     ' If no test matched, the raw numeric status is shown. Str puts a leading
                     ' space before a positive number.
-                    If b = False Then
+                    If bStatusShown = False Then
                         lblJobStatus1.BackColor = Color.Black
                         lblJobStatus1.ForeColor = Color.White
                         lblJobStatus1.Text = Str(CurrentJobInQ1.JobStatus)
@@ -226,13 +224,13 @@ Partial Public Class QmngrMain
                         lblJobStatus2.BackColor = Color.Orange
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "None"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Restarted) Then
                         lblJobStatus2.BackColor = Color.RoyalBlue
                         lblJobStatus2.ForeColor = Color.White
                         lblJobStatus2.Text = "Restarted"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Printed) Then
                         If JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_DONE Then
@@ -242,26 +240,26 @@ Partial Public Class QmngrMain
                         End If
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Printed"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Paused) Or _
                     (CurrentJobInQ2.HostingPrintQueue.QueueStatus And PrintQueueStatus.Paused) Then
                         lblJobStatus2.BackColor = Color.Gold
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Paused"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Retained) Then
                         lblJobStatus2.BackColor = Color.LimeGreen
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Retained"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Completed) Then
                         lblJobStatus2.BackColor = Color.LimeGreen
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Completed"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Printing) Then
                         lblJobStatus2.BackColor = Color.PaleGreen
@@ -269,31 +267,31 @@ Partial Public Class QmngrMain
                         lblJobStatus2.Text = "Printing"
                         lblPrinterStatus.Text = "Printer Status : Printing Color"
                         JobTitles(nTitleSelected).ShirtStatus = SHIRT_STATUS_COLOR_PRINTING
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Spooling) Then
                         lblJobStatus2.BackColor = Color.PaleGreen
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Spooling"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Blocked) Then
                         lblJobStatus2.BackColor = Color.Orange
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Blocked"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Deleted) Then
                         lblJobStatus2.BackColor = Color.RoyalBlue
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Deleted"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Deleting) Then
                         lblJobStatus2.BackColor = Color.RoyalBlue
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Deleting"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Error) Then
                         lblJobStatus2.BackColor = Color.Orange
@@ -303,33 +301,33 @@ Partial Public Class QmngrMain
                         If LastQ2JobStatus <> CurrentJobInQ2.JobStatus Then
                             My.Computer.FileSystem.WriteAllText(LogFileName, "ERROR : Color Print Queue Status" & vbCrLf, True)
                         End If
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.Offline) Then
                         lblJobStatus2.BackColor = Color.Orange
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Offline"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.PaperOut) Then
                         lblJobStatus2.BackColor = Color.Orange
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "PaperOut"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus And PrintJobStatus.UserIntervention) Then
                         lblJobStatus2.BackColor = Color.Orange
                         lblJobStatus2.ForeColor = Color.Black
                         lblJobStatus2.Text = "Help Me"
-                        b = True
+                        bStatusShown = True
                     End If
                     If (CurrentJobInQ2.JobStatus = PrintJobStatus.None) Then
                         lblJobStatus2.BackColor = Color.Black
                         lblJobStatus2.ForeColor = Color.White
                         lblJobStatus2.Text = "No Queue"
-                        b = True
+                        bStatusShown = True
                     End If
-                    If b = False Then
+                    If bStatusShown = False Then
                         lblJobStatus2.BackColor = Color.Black
                         lblJobStatus2.ForeColor = Color.White
                         lblJobStatus2.Text = Str(CurrentJobInQ2.JobStatus)
@@ -345,7 +343,6 @@ Partial Public Class QmngrMain
     ''' stopped.
     ''' </summary>
     Private Sub TryReleaseQ1()
-        Dim nOrigColor As Color
         ' While the queue is stopped, an incoming ready is recorded in bReadyReceivedP1 instead of
         ' releasing a job.
         If bIgnorePrintReadyP1 = False Then
