@@ -59,14 +59,14 @@ Partial Public Class QmngrMain
                             ' inches. The short setting below accepts more than 12 and less than
                             ' 26. The new position is only flagged for sending; this handler does
                             ' no serial I/O for it.
-                            If ((((Val(frmConfigDialog.PrintPos)) > 12) And ((Val(frmConfigDialog.PrintPos)) < 38.19))) Then
+                            If Val(frmConfigDialog.PrintPos) > 12 And Val(frmConfigDialog.PrintPos) < 38.19 Then
                                 nPrintPosition = Val(frmConfigDialog.PrintPos * 1440)
                                 bCmdSetPrintPosition = True
                             Else
                                 MsgBox("Your new print position was out of range and will be disregarded. I will accept anything between 12 and 38.", vbOKOnly, "New Print Position Discarded")
                             End If
                         Else
-                            If ((((Val(frmConfigDialog.PrintPos)) > 12) And ((Val(frmConfigDialog.PrintPos)) < 26))) Then
+                            If Val(frmConfigDialog.PrintPos) > 12 And Val(frmConfigDialog.PrintPos) < 26 Then
                                 nPrintPosition = Val(frmConfigDialog.PrintPos * 1440)
                                 bCmdSetPrintPosition = True
                             Else
@@ -334,7 +334,7 @@ Partial Public Class QmngrMain
             My.Computer.FileSystem.WriteAllText(LogFileName, "User deleted title", True)
 
             ' If there are shirts assigned to a color Q, cancel
-            If (((JobTitles(nTitleSelected).ColorJob) >= 0) And (nNumJobsQ1 > 0)) Then
+            If JobTitles(nTitleSelected).ColorJob >= 0 And nNumJobsQ1 > 0 Then
                 ' Cancel the Printing Job and add tracking information to log file
                 JobArrayQ1(JobTitles(nTitleSelected).ColorJob).JobInQ.Cancel()
                 My.Computer.FileSystem.WriteAllText(LogFileName, ", color", True)
@@ -381,7 +381,7 @@ Partial Public Class QmngrMain
             End If
 
             ' If there are shirts assigned to a white Q, cancel
-            If (((JobTitles(nTitleSelected).WhiteJob) >= 0) And (nNumJobsQ1 > 0)) Then
+            If JobTitles(nTitleSelected).WhiteJob >= 0 And nNumJobsQ1 > 0 Then
                 ' Cancel the Printing Job and add tracking information to log file
                 JobArrayQ1(JobTitles(nTitleSelected).WhiteJob).JobInQ.Cancel()
                 My.Computer.FileSystem.WriteAllText(LogFileName, ", white", True)

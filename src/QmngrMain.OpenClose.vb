@@ -10,7 +10,7 @@ Partial Public Class QmngrMain
         Dim iCntr As Integer
         ' With no active queue, neither the saved queue name nor the counters file is touched.
         If IsNothing(ActivePrintQue1) Then
-            My.Computer.FileSystem.WriteAllText(LogFileName, (Now.ToString() + " - Closed App with no active Q" & Chr(13) & Chr(10)), True)
+            My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString() + " - Closed App with no active Q" & vbCrLf, True)
         Else
             ' Instances 1 to 4 each keep their own setting. Any other instance number, including
             ' 0, shares the unnumbered one.
@@ -58,7 +58,7 @@ Partial Public Class QmngrMain
                 ' No need to remember anything so if there is a file get rid of it.
                 If My.Computer.FileSystem.FileExists("C:\qman\counters.dat") Then My.Computer.FileSystem.DeleteFile("C:\qman\counters.dat")
             End If
-            My.Computer.FileSystem.WriteAllText(LogFileName, (Now.ToString() + " - Closed App" & Chr(13) & Chr(10)), True)
+            My.Computer.FileSystem.WriteAllText(LogFileName, Now.ToString() + " - Closed App" & vbCrLf, True)
         End If
     End Sub
 
@@ -74,7 +74,7 @@ Partial Public Class QmngrMain
         Next
         ' Val reads leading digits, so "2abc" gives 2. A missing or non-numeric argument gives 0.
         nInstance = CInt(Val(savedInstanceArg))   ' Instance number is saved in "Push record" config in Q. 
-        If (nInstance) > 0 Then
+        If nInstance > 0 Then
             Me.Text = "Mod Queue Manager - Printer#" + savedInstanceArg + "  - Version: " + My.Application.Info.Version.ToString  ' If instance > 0 then this is a spitter
         Else
             If bTestMod Then
@@ -176,13 +176,13 @@ Partial Public Class QmngrMain
 
         ' The name is built from year, month, day, hour and minute, e.g. log202401051407.txt. Two
         ' starts in the same minute share one file.
-        LogFileName = "C:\qman\log" + (Year(Now)).ToString + (Month(Now)).ToString("D2") + (Microsoft.VisualBasic.DateAndTime.Day(Now)).ToString("D2") + (Microsoft.VisualBasic.DateAndTime.Hour(Now)).ToString("D2") + (Microsoft.VisualBasic.DateAndTime.Minute(Now)).ToString("D2") + ".txt"
+        LogFileName = "C:\qman\log" + Year(Now).ToString + Month(Now).ToString("D2") + Microsoft.VisualBasic.DateAndTime.Day(Now).ToString("D2") + Hour(Now).ToString("D2") + Minute(Now).ToString("D2") + ".txt"
         ' WriteAllText fails if the folder does not exist, so it is created first.
         My.Computer.FileSystem.CreateDirectory("C:\qman")
         ' Passing False truncates the file, so a second start in the same minute replaces the
         ' first log. Later writes append.
-        My.Computer.FileSystem.WriteAllText(LogFileName, ("Starting : " & Me.Text & Chr(13) & Chr(10)), False)
-        My.Computer.FileSystem.WriteAllText(LogFileName, ("From     : " & My.Computer.FileSystem.CurrentDirectory.ToString & Chr(13) & Chr(10)), True)
+        My.Computer.FileSystem.WriteAllText(LogFileName, "Starting : " & Me.Text & vbCrLf, False)
+        My.Computer.FileSystem.WriteAllText(LogFileName, "From     : " & My.Computer.FileSystem.CurrentDirectory & vbCrLf, True)
 
         CurrentPrinterModel = 1 ' Default to 1200 
 
