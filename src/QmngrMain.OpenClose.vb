@@ -78,7 +78,7 @@ Partial Public Class QmngrMain
             Me.Text = "Mod Queue Manager - Printer#" + savedInstanceArg + "  - Version: " + My.Application.Info.Version.ToString  ' If instance > 0 then this is a spitter
         Else
             If bTestMod Then
-                Me.Text = "Mod Queue Manager - " + My.Application.Info.Version.ToString + "  " + "TEST " + Str(0) ' Mod for separate base test. 
+                Me.Text = "Mod Queue Manager - " + My.Application.Info.Version.ToString + "  " + "TEST " + Str(TEST) ' Mod for separate base test. 
             Else
                 Me.Text = "Mod Queue Manager - " + My.Application.Info.Version.ToString
             End If
