@@ -382,7 +382,6 @@ Partial Public Class QmngrMain
 
     Private Sub FindQueues()
         'get count of existing queues - alas, microsoft says this call may be inefficient and it is a pain!
-        Dim Index As Integer = 0
         Dim cnt As Integer = 0
         My.Computer.FileSystem.WriteAllText(LogFileName, "Find Queues" & vbCrLf, True)
 
