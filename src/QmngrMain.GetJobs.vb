@@ -125,8 +125,8 @@ Partial Public Class QmngrMain
                 Else
                     nInStrValue = InStr(JobArrayQ1(ptrOffset).JobName, "- color)")
                     If nInStrValue > 1 Then
-                        ' "2 - color)" marks the second layer of a white/color pair (Layer 3). Any
-                        ' other "- color)" job becomes a color-only title (Layer 2).
+                        ' "2 - color)" marks the second layer of a white/color pair (LAYER_2_COLOR).
+                        ' Any other "- color)" job becomes a color-only title (LAYER_1_COLOR).
                         If InStr(JobArrayQ1(ptrOffset).JobName, "2 - color)") <> 0 Then
                             JobArrayQ1(ptrOffset).Layer = LAYER_2_COLOR
                         Else
@@ -211,7 +211,7 @@ Partial Public Class QmngrMain
                         If JobArrayQ1(ptrOffset).ImageName = JobArrayQ1(ptrOffset - 1).ImageName Then
                             ' Pairing needs three things: the job just before is white, it has the
                             ' same image name, and the last title was built from that white job.
-                            ' Any other Layer 3 job becomes its own color-only title, and a
+                            ' Any other LAYER_2_COLOR job becomes its own color-only title, and a
                             ' warning is shown.
                             If JobTitles(nNewTitleIndex - 1).ImageTitle = JobArrayQ1(ptrOffset).ImageName And _
                                 JobTitles(nNewTitleIndex - 1).WhiteJob = ptrOffset - 1 Then
